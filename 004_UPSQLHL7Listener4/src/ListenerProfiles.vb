@@ -766,6 +766,12 @@ Top:
             End Try
         End Get
     End Property
+    ''' <summary>The enabled profiles of one service instance; 0 counts those of every instance.</summary>
+    Default Public ReadOnly Property NumberOfEnabled(ByVal intServiceInstance As Integer) As Integer
+        Get
+            Return EnabledProfileCount(intServiceInstance)
+        End Get
+    End Property
     ''' <summary>
     ''' Any value of 0 or less returns every enabled profile, and a positive value keeps only that
     ''' service instance. The list is new, but the profiles in it are shared. On error an empty list

@@ -151,7 +151,7 @@ Friend Class SchemaTablesInfo
             If strSegmentName.ToUpper = "OBX" And intField = 5 Then
                 strColumnName = "OBX_ResultData"
             End If
-            ' This goes through DBTableInfo's default property ColumnExists. Any exception in the
+            ' This goes through DBTableInfo's default property Item. Any exception in the
             ' lookup yields False.
             Return (objTable(strColumnName))
         Catch ex As Exception
@@ -645,7 +645,7 @@ Friend Class DBTableInfo
     End Property
 
 
-    Default ReadOnly Property ColumnExists(strColumnName As String) As Boolean
+    Default ReadOnly Property Item(strColumnName As String) As Boolean
         Get
             Dim intindex As Integer
             intindex = _Columns.IndexOfKey(strColumnName.ToUpper)

@@ -15,7 +15,7 @@ Module modAlraRixCommon
     Public Function OpenAnyFileURL(ByVal strProgramURL As String, Optional ByVal strArguments As String = "") As Boolean
         Try
             Dim x As Process
-            If strArguments.Length = 0 Then
+            If strArguments.Length > 0 Then
                 x = Process.Start(strProgramURL, strArguments)
             Else
                 x = Process.Start(strProgramURL)
@@ -354,7 +354,7 @@ errHand:
             ' since midnight.
             Return Guid.NewGuid.ToString.Replace("-", "").ToUpper
         Catch ex As Exception
-            Return Timer.ToString.ToUpper
+            Return DateAndTime.Timer.ToString.ToUpper
         End Try
     End Function
 

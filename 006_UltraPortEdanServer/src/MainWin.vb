@@ -987,7 +987,7 @@ Public Class MainWin
 
             If SendToSQLListener(sMsg) Then
                 ProcessStatusMessage("STATUS|ONLINE")
-                MyHL7Watcher.Refresh()
+                MyHL7Watcher.Refresh(MyHL7Watcher.FileName)
                 File.WriteAllText(LastMessageSentFileName, sMsg.Value)
                 Return True
 
@@ -1039,7 +1039,7 @@ Public Class MainWin
                                     measurementCount += 1
                                     lineNo += 1
                                     seg.Field(1).Value = lineNo.ToString
-                                    seg.Field(3).SetComponentValue(1, 1, msr.DisplayValue)
+                                    seg.Field(3).ComponentValue(1, 1) = msr.DisplayValue
                                     OurHL7.Append(seg.Value & oMsg.SegmentDelimiter)
                                 End If
                             End If
@@ -1091,7 +1091,6 @@ Public Class MainWin
                 Return strStatus
             End If
 
-            strStatus &= LastClientStateString & "|" & TotalClientMessages.ToString & "|" & Now.ToString(UNIVERSALDATEFORMAT)
             If (Now - LastStatusMessage).TotalSeconds > 15 Then
                 strStatus &= "IDLE|" & TotalClientMessages.ToString & "|" & Now.ToString(UNIVERSALDATEFORMAT)
             Else

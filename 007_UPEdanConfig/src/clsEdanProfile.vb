@@ -378,6 +378,24 @@ Friend Class EdanProfile
         End Try
     End Function
     Property MyUtilities As HL7Utilities
+    Function MeasurementExists(sMeasurement As String) As Boolean
+        Return ListOfMeasurements.IndexOfKey(sMeasurement.ToUpper) >= 0
+    End Function
+    Function MeasurementIsRequired(sMeasurement As String) As Boolean
+        Return MeasurementExists(sMeasurement) AndAlso ListOfMeasurements(sMeasurement.ToUpper).IsRequired
+    End Function
+    ''' <summary>
+    ''' A name not in the list gets a measurement whose display value is the name itself.
+    ''' </summary>
+    Function GetMeasurement(sMeasurement As String) As InterfaceMeasurement
+        If MeasurementExists(sMeasurement) Then Return ListOfMeasurements(sMeasurement.ToUpper)
+        Return New InterfaceMeasurement(sMeasurement)
+    End Function
+    ReadOnly Property RequiredMeasurements As List(Of InterfaceMeasurement)
+        Get
+            Return ListOfMeasurements.Values.Where(Function(m) m.IsRequired).ToList
+        End Get
+    End Property
     ReadOnly Property MeasurementCount As Integer
         Get
             Return ListOfMeasurements.Count

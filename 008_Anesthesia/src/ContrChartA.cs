@@ -82,7 +82,7 @@ namespace Anesthesia {
                     foreach (Control control in formOpenDentalSender.Controls) {
                         // The chart is found by its control name, so renaming that control
                         // silently stops the refresh.
-                        if (control.Name == "ContrChart") {
+                        if (control.Name == "ControlChart") {
                             ContrChart = (ControlChart)control;
                             ContrChart.ModuleSelected(patNum, false);
                         }

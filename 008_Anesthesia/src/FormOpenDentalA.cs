@@ -76,7 +76,7 @@ namespace Anesthesia {
 
     public bool disposing;   
 
-    public static string thisPCName;
+    public static string thisPCName = Environment.MachineName;
     public static AppDomain domainAnesthesia;
     public static string beforeDelim;
     public static string afterDelim;
@@ -300,7 +300,7 @@ namespace Anesthesia {
           
       }
 
-			OpenDental.UI.MenuItemOD item = new OpenDental.UI.MenuItemOD();
+			OpenDental.UI.MenuItemOD item = menuItemAnesthesia = new OpenDental.UI.MenuItemOD();
 			item.Text = "&Anesthesia";
 			item.Name = "Anesthesia";
 			item.Font = sender.Font;
@@ -604,7 +604,7 @@ namespace Anesthesia {
       string command=string.Empty;
       long curFirstUserNum=0;
       try {
-        AnesthPrefs.GetFirstUser(procNum);        
+        curFirstUserNum = AnesthPrefs.GetFirstUser(procNum);        
       }
       catch { 
         curFirstUserNum = Security.CurUser.UserNum;

@@ -27,10 +27,6 @@ namespace Anesthesia {
                 // Only the first 256 bytes of the reply are read, so the acknowledgement segment
                 // has to fall inside them.
                 Byte[] bytesReceived = new Byte[256];
-                // The IPAddress and port arguments are overwritten here, so the values passed in
-                // are never used.
-                IPAddress = "192.168.1.8";
-                port = 6000;
                 Socket socket = ConnectSocket(IPAddress, port);
                 if (socket == null)
                     return false;

@@ -334,6 +334,9 @@ Public Class FrmMain
             ' Profiles are reloaded from their store before anything below reads counts or builds
             ' the data table.
             MyListenerProfiles.Refresh()
+            ' The shared module holds the service's own instance; run locally, this program takes the
+            ' enabled profiles of every instance (0).
+            SERVICEINSTANCE = 0
             Dim blnUseSingleCPU As Boolean = MyListenerProfiles.UseSingleCPU
             SetUpImageLists()
             MyHL7Controller.Utilities.OnlineHelpURL = "https://www.vendor.example/Documentation/APIs/SqlListener/index.html"

@@ -706,6 +706,14 @@ Friend Class clsApplicationIsRunning
                     End If
                 Next
             End If
+            ' Under Mono a program runs in the runtime's process (named "mono..."), whose command
+            ' line names the program's .exe.
+            For Each prc As Process In Process.GetProcesses()
+                Try
+                    If prc.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & prc.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return True
+                Catch ex As Exception
+                End Try
+            Next
             Return False
         Catch ex As Exception
             ' Any failure while listing processes is reported as not running.

@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Text;
 using System.Xml;
-using UltraPortCalviRex472;
+using UltraPortHL7FW462;
 
 namespace SchemaEngineAPI
 {

@@ -433,7 +433,7 @@ Public Class HL7Router
                     End If
                 End If
                 ClearErrors()
-                If modAlraRixCommon.IsValidPortNumber(SendToPortNumber) = False Then
+                If modAlraRixCommon.ValidPortNumber(SendToPortNumber) = False Then
                     SetException("Invalid Port Number. Must be > 0 and < 65536", "OpenConnectionToListener()", 433876)
                     Return False
                 End If
@@ -559,7 +559,7 @@ Public Class HL7Router
     Public Function TestConnection(strSendToIPAddress As String, nPortNumber As Integer) As Boolean
         Try
             ClearErrors()
-            If modAlraRixCommon.IsValidPortNumber(nPortNumber) = False Then
+            If modAlraRixCommon.ValidPortNumber(nPortNumber) = False Then
                 SetException("Invalid Port Number. Must be > 0 and < 65536", "TestConnection()", 433861)
                 Return False
             End If
@@ -590,7 +590,7 @@ Public Class HL7Router
     Public Function TestConnection(nPortNumber As Integer) As Boolean
         Try
             ClearErrors()
-            If modAlraRixCommon.IsValidPortNumber(nPortNumber) = False Then
+            If modAlraRixCommon.ValidPortNumber(nPortNumber) = False Then
                 SetException("Invalid Port Number. Must be > 0 and < 65536", "TestConnection()", 433861)
                 Return False
             End If
@@ -621,13 +621,13 @@ Public Class HL7Router
         End Try
     End Function
     Public Function PortNumberIsValid(intPortNumber As Integer) As Boolean
-        Return modAlraRixCommon.IsValidPortNumber(intPortNumber)
+        Return modAlraRixCommon.ValidPortNumber(intPortNumber)
     End Function
     Public Function PortNumberIsValid(strPortNumber As String) As Boolean
         Try
             ' Non-numeric or out-of-range text makes CInt throw, which gives False. Fractional
             ' text is rounded, so "80.4" is checked as 80.
-            Return modAlraRixCommon.IsValidPortNumber(CInt(strPortNumber))
+            Return modAlraRixCommon.ValidPortNumber(CInt(strPortNumber))
         Catch ex As Exception
             Return False
         End Try

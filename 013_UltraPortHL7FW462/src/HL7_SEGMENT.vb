@@ -1113,10 +1113,10 @@ Public Class HL7Component
     ''' This provides for the fact that the sender could send malformed data. This way an EXCEPTION does not 
     ''' cause a break in the business logic.</remarks>
     ''' </returns>
-    ''' <remarks>Default Property for non-HL7Component Types such as Segment.Field(3).Instance(1)
+    ''' <remarks>Not a default property (its only parameter is optional); read it by name, as Segment.Field(3).Instance(1) is read
     ''' <para>Also used for SubComponentCount, SubComponentValue and SubComponentValue Indexed values such
     ''' as Field.Component(ComponentNumber, InstanceNumber).SubComponentValue(3)</para></remarks>
-    Default Public ReadOnly Property SubComponentNumericValue(Optional ByVal nSubComponentIndex As Integer = 1) As HL7NumberConverter
+    Public ReadOnly Property SubComponentNumericValue(Optional ByVal nSubComponentIndex As Integer = 1) As HL7NumberConverter
         Get
             Dim result As New HL7NumberConverter
             Dim index As Integer = nSubComponentIndex - 1

@@ -1,5 +1,4 @@
 Imports System.Timers
-Imports UltraPortHL7Controller
 ''' <summary>
 ''' Polls one file on a System.Timers.Timer and compares its size and modified time against a stored
 ''' baseline. Timer events arrive on a thread-pool thread, while the first check runs on the thread

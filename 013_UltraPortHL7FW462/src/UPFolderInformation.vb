@@ -1,5 +1,4 @@
 Imports System.IO
-Imports UltraPortHL7Controller
 ''' <summary>
 ''' Wraps one folder path, kept with a trailing backslash, and lists the files and subfolders under
 ''' it.

@@ -474,7 +474,7 @@ Public Class UPServiceController
                         _ServicePath = Replace(_ServicePath, """", "")
                     End If
                     If _ServicePath.Length > 0 Then
-                        Dim strPath = GetFileFolder(_ServicePath)
+                        Dim strPath = GetFilePath(_ServicePath)
                         _ServicePath = _ParentController.Utilities.AddABackSlash(strPath)
                     End If
 

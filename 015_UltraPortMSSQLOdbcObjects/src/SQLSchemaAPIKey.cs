@@ -152,6 +152,15 @@ namespace UltraPortMSSQLOdbcObjects
 
         public string DSN { get; internal set; } = "";
 
+        public string DatabaseName { get { return DSN; } }
+
+        /// <summary>
+        /// The schema that owns the tables (INFORMATION_SCHEMA's TABLE_SCHEMA); the database lies within the DSN.
+        /// </summary>
+        public string Catalog { get { return "dbo"; } }
+
+        public bool ForceISAMStorage { get { return false; } }
+
         public string HL7VendorName { get; private set; }
 
         public string HL7VendorVersion { get; private set; }
@@ -203,7 +212,7 @@ namespace UltraPortMSSQLOdbcObjects
 
         internal bool LogTruncationToErrors()
         {
-            return DataTruncationWarningLevel == SQL_IMPORTAPIWARNINGLEVEL.enSQLDoNothing;
+            return DataTruncationWarningLevel == SQL_IMPORTAPIWARNINGLEVEL.enSQLAddToWarningTable;
         }
 
         internal string SchemaMasterTableName { get; private set; } = "";
@@ -234,7 +243,7 @@ namespace UltraPortMSSQLOdbcObjects
         {
             Utils = new HTUtilities(oVB);
             Refresh(APIKeyOrFile);
-            if (!IsRunnable && SchemaType == 1)
+            if (!IsRunnable && SchemaType == 3)
             {
                 SecondChanceRefresh();
             }
@@ -740,7 +749,7 @@ namespace UltraPortMSSQLOdbcObjects
                     return false;
                 }
                 DSN = hTXml2.GetAttribute(rootElement, "DSN", "");
-                StoreSegmentDataInManifest = bool.Parse(hTXml2.GetAttribute(rootElement, "STORESEGMENTDATA", ""));
+                StoreSegmentDataInManifest = bool.Parse(hTXml2.GetAttribute(rootElement, "STORESEGMENTDATA", "False"));
                 AutoTrain = bool.Parse(hTXml2.GetAttribute(rootElement, "AUTOTRAIN", "True"));
                 UseODBCLogin = bool.Parse(hTXml2.GetAttribute(rootElement, "USEODBCLOGIN", ""));
                 if (!UseODBCLogin)

@@ -59,6 +59,8 @@ namespace UltraPortMySQLObjects
 
         public string DatabaseName { get; internal set; } = "";
 
+        public string Catalog { get { return DatabaseName; } }
+
         /// <summary>
         /// DataTable Column Data Truncation Exceptions
         /// 0 = Log to System log; and Truncate
@@ -205,7 +207,7 @@ namespace UltraPortMySQLObjects
 
         internal bool LogTruncationToErrors()
         {
-            if (this.DataTruncationWarningLevel == SQL_IMPORTAPIWARNINGLEVEL.enSQLDoNothing) { return true; }
+            if (this.DataTruncationWarningLevel == SQL_IMPORTAPIWARNINGLEVEL.enSQLAddToWarningTable) { return true; }
             return false;
         }
 
@@ -685,7 +687,7 @@ namespace UltraPortMySQLObjects
 
                 this.UseTrustedConnection = bool.Parse(secXML.GetAttribute(nodAPIKey, "DB_TRUSTEDCONNECTION", "true"));
                 this.UseAzureConnection = bool.Parse(secXML.GetAttribute(nodAPIKey, "USEALTERNATESQLDRIVER", ""));
-                this.StoreSegmentDataInManifest = bool.Parse(secXML.GetAttribute(nodAPIKey, "STORESEGMENTDATA", ""));
+                this.StoreSegmentDataInManifest = bool.Parse(secXML.GetAttribute(nodAPIKey, "STORESEGMENTDATA", "False"));
                 this.AutoTrain = bool.Parse(secXML.GetAttribute(nodAPIKey, "AUTOTRAIN", "True"));
                 this.ForceISAMStorage = bool.Parse(secXML.GetAttribute(nodAPIKey, "FORCEMYISAM", "True"));
                 this.SpecifyPortNumber = bool.Parse(secXML.GetAttribute(nodAPIKey, "USEALTERNATEMYSQLPORT", "False"));

@@ -337,6 +337,14 @@ namespace UltraPortMySQLOdbcObjects
         {
             get { return AllSegments.Count; } 
         }
+        public List<HL7DataSegmentDef> GetAllSegments()
+        {
+            return new List<HL7DataSegmentDef>(AllSegments.Values);
+        }
+        public List<HL7DataTypeDef> GetAllDataTypes()
+        {
+            return new List<HL7DataTypeDef>(AllDataTypes.Values);
+        }
         /// <summary>
         /// When nothing is loaded, or the stored value is null, the result is one year before now
         /// rather than a fixed date.

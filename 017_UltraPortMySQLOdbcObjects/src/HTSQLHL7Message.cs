@@ -278,7 +278,10 @@ namespace UltraPortMySQLOdbcObjects
         {
             TFE_FailAsNormal = 0,
             TFE_RefreshAndRetry = 1,
-            TFE_RefreshAndRetrain = 2
+            TFE_RefreshAndRetrain = 2,
+            // The listener's names: errors fail the import; with auto-training, refresh and retrain instead.
+            MAKE_ERRORS_FATAL = TFE_FailAsNormal,
+            MAKE_WARNINGS_NONFATAL = TFE_RefreshAndRetrain
         }
 
 

@@ -55,6 +55,16 @@ namespace UltraPortMySQLOdbcObjects
         public int MaximumErrorTableEntries { get;  set;} = 15;
         internal int WarningCount;
         public string TestSQL = "";
+        /// <summary>
+        /// The current time in the key's SQL dialect (SQL Server has no Now()).
+        /// </summary>
+        string SqlNow
+        {
+            get
+            {
+                return (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MicrosoftSQLServer || MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC) ? "GetDate()" : "Now()";
+            }
+        }
 
         internal SQLHL7Importer(SQLSchemaAPIKey oKey, HL7MessageEncoder preferredEncoder) :base(oKey)
         {
@@ -347,13 +357,13 @@ namespace UltraPortMySQLOdbcObjects
                 oTransaction.Add("MessageID", MessageID, true);
                 // The flag false passes the text unquoted, so Now() is evaluated by the database.
                 // Numeric columns use false for the same reason.
-                oTransaction.Add("DateLoaded", "Now()", false);
+                oTransaction.Add("DateLoaded", SqlNow, false);
                 LoadCount = 1;
             }
             oTransaction.Add("VendorName", oVB.TruncateTo(MyKey.HL7VendorName,50), true);
             oTransaction.Add("VendorVersion", MyKey.HL7VendorVersion, true);
             oTransaction.Add("MsgControl", myMessage.MessageControlID, true);
-            oTransaction.Add("LastLoaded", "Now()", false);
+            oTransaction.Add("LastLoaded", SqlNow, false);
             oTransaction.Add("LoadCount", LoadCount.ToString(), false);
             if (myMessage.MessageType.Length == 0)
                 oTransaction.Add("MsgType", "{None}", true);
@@ -448,7 +458,7 @@ namespace UltraPortMySQLOdbcObjects
                     {
                         TableInsertMaker oEntry = new TableInsertMaker(this, MyKey.MessageErrorsTableName, xVal);
                         oEntry.Add("Error_ID", Guid.NewGuid().ToString(), true);
-                        oEntry.Add("DateLoaded", "Now()", false);
+                        oEntry.Add("DateLoaded", SqlNow, false);
                         oEntry.Add("MessageID", this.MessageID, true);
                         string sMsg = MissingSegmentTables.Values[xVal];
                         oEntry.Add("ErrorMessage", "There are no schema tables to support the [" + sMsg + "] HL7 segment", true);
@@ -470,7 +480,7 @@ namespace UltraPortMySQLOdbcObjects
                         TableInsertMaker oEntry = new TableInsertMaker(this, MyKey.MessageErrorsTableName, xVal + 1000);
                         string sVal = MissingFieldLogTransactions.Values[xVal];
                         oEntry.Add("Error_ID", Guid.NewGuid().ToString(), true);
-                        oEntry.Add("DateLoaded", "Now()", false);
+                        oEntry.Add("DateLoaded", SqlNow, false);
                         oEntry.Add("MessageID", this.MessageID, true);
                         oEntry.Add("ErrorMessage", "This HL7 field is missing [" + sVal + " + any component fields] from the Schema Tables.", true);
                         this.ErrorLogTransaction.Add(oEntry);
@@ -489,7 +499,7 @@ namespace UltraPortMySQLOdbcObjects
                         TableInsertMaker oEntry = new TableInsertMaker(this, MyKey.MessageErrorsTableName, xVal + 10000);
                         HL7ImporterColumn oCol = MissingComponentLogTransactions[xVal];
                         oEntry.Add("Error_ID", Guid.NewGuid().ToString(), true);
-                        oEntry.Add("DateLoaded", "Now()", false);
+                        oEntry.Add("DateLoaded", SqlNow, false);
                         oEntry.Add("MessageID", this.MessageID, true);
                         oEntry.Add("ErrorMessage", "This data column [" + oCol.ColumnName + "] is missing from the table [" + oCol.TableName + "].", true);
                         this.ErrorLogTransaction.Add(oEntry);
@@ -509,7 +519,7 @@ namespace UltraPortMySQLOdbcObjects
                         HL7ImporterColumn oCol = TruncationLogTransactions[xVal];
 
                         oEntry.Add("Error_ID", Guid.NewGuid().ToString(), true);
-                        oEntry.Add("DateLoaded", "Now()", false);
+                        oEntry.Add("DateLoaded", SqlNow, false);
                         oEntry.Add("MessageID", this.MessageID, true);
                         string sVal = "Value in table [" + oCol.TableName + "] column [" + oCol.ColumnName + "] was truncated to " + oCol.ColumnSize.ToString() + " bytes from " + oCol.SuggestedSize.ToString() + " bytes. ";
                         string sTest = oCol.OffendingValue;

@@ -544,7 +544,7 @@ namespace UltraPortMySQLOdbcObjects
             Utils = new HTUtilities(oVB);  // Must be after Creating oVB or will cause a NULL exception.
             Refresh(APIKeyOrFile);
             if (IsRunnable == false)
-                if (SchemaType == 1)
+                if (SchemaType == 2)
                     SecondChanceRefresh();
         }
 
@@ -1157,7 +1157,7 @@ namespace UltraPortMySQLOdbcObjects
 
                 }
 
-                StoreSegmentDataInManifest = bool.Parse(oMyXML.GetAttribute(oElement, "STORESEGMENTDATA", ""));
+                StoreSegmentDataInManifest = bool.Parse(oMyXML.GetAttribute(oElement, "STORESEGMENTDATA", "False"));
                 AutoTrain = bool.Parse(oMyXML.GetAttribute(oElement, "AUTOTRAIN", "True"));
                 ForceISAMStorage = bool.Parse(oMyXML.GetAttribute(oElement, "FORCEMYISAM", "True"));
                 AllowAPIToAlterSchema = bool.Parse(oMyXML.GetAttribute(oElement, "ALLOWAPITOALTERSCHEMA", "false"));

@@ -671,6 +671,8 @@ namespace UltraPortMySQLOdbcObjects
             ClearErrors();
             System.Collections.Generic.List<string> tmpSQLList = new System.Collections.Generic.List<string>();
             string ERROR_MessageTable = SchemaPrefix + "_MessageErrors";
+            // SQL Server (015 compiles this engine too) has no Now().
+            string sqlNow = conn.myKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "GetDate()" : "Now()";
             // Reset per call, then increased only after a group's transaction succeeds. It counts
             // statements run, not tables or columns.
             TotalSuggestionsFixed = 0;
@@ -695,7 +697,7 @@ namespace UltraPortMySQLOdbcObjects
                     // default 1048. Each log row gets a new GUID as Error_ID, and the MessageID
                     // 'SchemaTraining()' marks rows written by this method.
                     string actualErrorMessage = conn.oVB.SQuote(conn.oVB.Mid(AddSegmentSuggestions[i], 1, (int)(ErrorMessageColumnSize - 50)));
-                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + ",Now(), 'SchemaTraining()', " + actualErrorMessage + ");";
+                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + "," + sqlNow + ", 'SchemaTraining()', " + actualErrorMessage + ");";
                     tmpSQLList.Add(AddSegmentSuggestions[i]);
                     tmpSQLList.Add(insertSQL);
                 }
@@ -717,7 +719,7 @@ namespace UltraPortMySQLOdbcObjects
                 for (int i = 0; i < AddSegmentBSuggestions.Count; i++)
                 {
                     string actualErrorMessage = conn.oVB.SQuote(conn.oVB.Mid(AddSegmentBSuggestions[i], 1, (int)(ErrorMessageColumnSize - 50)));
-                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + ",Now(), 'SchemaTraining()', " + actualErrorMessage + ");";
+                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + "," + sqlNow + ", 'SchemaTraining()', " + actualErrorMessage + ");";
                     tmpSQLList.Add(AddSegmentBSuggestions[i]);
                     tmpSQLList.Add(insertSQL);
                 }
@@ -737,7 +739,7 @@ namespace UltraPortMySQLOdbcObjects
                 for (int i = 0; i < AddColumnSuggestions.Count; i++)
                 {
                     string actualErrorMessage = conn.oVB.SQuote(conn.oVB.Mid(AddColumnSuggestions[i], 1, (int)(ErrorMessageColumnSize - 50)));
-                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + ",Now(), 'SchemaTraining()', " + actualErrorMessage + ");";
+                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + "," + sqlNow + ", 'SchemaTraining()', " + actualErrorMessage + ");";
                     tmpSQLList.Add(AddColumnSuggestions[i]);
                     tmpSQLList.Add(insertSQL);
                 }
@@ -757,7 +759,7 @@ namespace UltraPortMySQLOdbcObjects
                 for (int i = 0; i < AlterColumnSuggestions.Count; i++)
                 {
                     string actualErrorMessage = conn.oVB.SQuote(conn.oVB.Mid(AlterColumnSuggestions[i], 1, (int)(ErrorMessageColumnSize - 50)));
-                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + ",Now(), 'SchemaTraining()', " + actualErrorMessage + ");";
+                    string insertSQL = "Insert Into " + ERROR_MessageTable + " (Error_ID,DateLoaded,MessageID,ErrorMessage) VALUES (" + conn.oVB.SQuote(System.Guid.NewGuid().ToString()) + "," + sqlNow + ", 'SchemaTraining()', " + actualErrorMessage + ");";
                     tmpSQLList.Add(AlterColumnSuggestions[i]);
                     tmpSQLList.Add(insertSQL);
                 }

@@ -300,9 +300,12 @@ namespace UltraPortMySQLOdbcObjects
                 for (int I = 0; I < oView.Count; I++)
                 {//-----------------------------------
                     string sKey = oVB.StringFromDB(oView[I]["TABLE_NAME"]);
-                    // Limit 0 returns the columns without rows. The table name is joined in
-                    // directly and is not quoted.
-                    sSQL = "Select * From " + sKey + " Order By MessageID Limit 0;";
+                    // Limit 0 (Top 0 on SQL Server, which 015 reaches through this engine) returns the
+                    // columns without rows. The table name is joined in directly and is not quoted.
+                    if (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC)
+                        sSQL = "Select Top 0 * From " + sKey + ";";
+                    else
+                        sSQL = "Select * From " + sKey + " Order By MessageID Limit 0;";
                     DataTable oDT = conn.OpenSQLDataTable(sSQL, sKey, false);
                     if (oDT.Columns.Count > 0)
                     {

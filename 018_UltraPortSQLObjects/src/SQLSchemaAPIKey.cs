@@ -1075,7 +1075,7 @@ namespace UltraPortSQLObjects
 
                 HTXml myKeyXML = new HTXml();
                 HTXml myDecryptedKey = new HTXml();
-                XmlNode root;
+                XmlElement root;
                 string vendorXML;
 
                 APIKeyValue = "";
@@ -1235,7 +1235,7 @@ namespace UltraPortSQLObjects
                 UseAzureConnection = Boolean.Parse(myDecryptedKey.GetAttribute(root, "USEALTERNATESQLDRIVER", "False"));
 
 
-                StoreSegmentDataInManifest = Boolean.Parse(myDecryptedKey.GetAttribute(root, "STORESEGMENTDATA", ""));
+                StoreSegmentDataInManifest = Boolean.Parse(myDecryptedKey.GetAttribute(root, "STORESEGMENTDATA", "False"));
 
                 AutoTrain = Boolean.Parse(myDecryptedKey.GetAttribute(root, "AUTOTRAIN", "False"));
 

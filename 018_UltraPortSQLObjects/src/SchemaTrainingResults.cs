@@ -36,7 +36,7 @@ namespace UltraPortSQLObjects
             get { return LastException.ExceptionMessage; }
         }
 
-        public HL7Toolkit.HL7Tools.HTException LastException { get; private set; } = new HL7Toolkit.HL7Tools.HTException();
+        public HTException LastException { get; private set; } = new HTException();
         public int PassNumber { get; internal set; } = 1;
         
         private bool AllowAPIToAlterSchema = false;

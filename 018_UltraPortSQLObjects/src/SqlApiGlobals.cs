@@ -103,7 +103,7 @@ namespace UltraPortSQLObjects
            return false;
         }
 
-        public static bool HasFatalException(HL7Toolkit.HL7Tools.HTException oException)
+        public static bool HasFatalException(HTException oException)
         {
             return IsFatalException(oException.ExceptionNumber);
         }

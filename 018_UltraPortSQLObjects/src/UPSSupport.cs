@@ -61,6 +61,7 @@ namespace UltraPortSQLObjects
         enSQLDoNothing = -1,      //do not log the error, ignore and continue
         enSQLAddToWarningTable,   //log the error in the warning table, block the import and continue
         enSQLFatal,               //log the error, rerturn a pass on status and thrOW an exception in the package
-        enSQLUseColumnC0
+        enSQLUseColumnC0,
+        SQL_IMPORT_WARNINGLEVEL_INFO = enSQLAddToWarningTable   //the listener's name: log in the warning table and continue
     }
 }

@@ -683,6 +683,10 @@ namespace UltraPortSQLObjects
             if (!String.IsNullOrEmpty(strToQuote))
             {
                 string replStr = this.Replace(strToQuote, "'", "''");
+#if MYSQL
+                // MySQL reads a backslash in a literal as an escape (HL7's ^~\& would lose it).
+                replStr = replStr.Replace("\\", "\\\\");
+#endif
                 sb.Append(replStr);
             }
             sb.Append("'");

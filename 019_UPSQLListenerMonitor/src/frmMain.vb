@@ -297,9 +297,9 @@ Public Class frmMain
                 Else
                     lblDataFolder.ForeColor = Color.Red
                 End If
-                ' Today's log is TrafficLogFolder & "Traffic.yyyyMMdd.<short name>.log". The
-                ' folder is joined directly, so it must end with a path separator.
-                Dim cF As String = cP.TrafficLogFolder & "Traffic." & Date.Now.ToString("yyyyMMdd") & "." & cP.ProfileShortName & ".log"
+                ' Today's log is the file the listener writes: TrafficLogFolder & Stats_LogFileTitle
+                ' ("Traffic.<short name>.yyyyMMdd.txt"). The folder must end with a path separator.
+                Dim cF As String = cP.Stats_LogFileName
                 If IsFile(cF) = False Then
                     lblLastTraffic.Text = "No listener traffic today"
                 Else
@@ -372,7 +372,7 @@ Public Class frmMain
             Dim DT As Date = Date.Now
             With MyProfilesObject
                 If .IsLoaded = True Then
-                    If DateDiff(DateInterval.Second, .LastUpdatedStatus, DT) > 30 Then
+                    If DateDiff(Microsoft.VisualBasic.DateInterval.Second, .LastUpdatedStatus, DT) > 30 Then
                         RefreshALL()
                     End If
                 End If
@@ -442,7 +442,7 @@ Public Class frmMain
             End If
             ' Must match the name pattern in RefreshSelectedDetails. lblShortName is the profile
             ' currently shown.
-            MyFileName = MyFolder & "Traffic." & Date.Now.ToString("yyyyMMdd") & "." & lblShortName.Text & ".log"
+            MyFileName = MyFolder & "Traffic." & lblShortName.Text & "." & Date.Now.ToString("yyyyMMdd") & ".txt"
             If IsFile(MyFileName) = False Then
                 MessageBox.Show("There is no Traffic Log for today. Either there have been no messages received or it has been deleted.", "File Not Found", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return

@@ -1,0 +1,44 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports UPSQLListenerMonitor
+Imports Xunit
+
+Public Class MonitorTests
+    ' Job 1: the profiles file is loaded into the tree and each enabled profile's port is polled.
+    <Fact>
+    Public Sub TreeShowsOnlineAndOfflineProfiles()
+        Dim onL As New TcpListener(IPAddress.Loopback, 0)
+        onL.Start()
+        Dim offL As New TcpListener(IPAddress.Loopback, 0)
+        offL.Start()
+        Dim onPort = CType(onL.LocalEndpoint, IPEndPoint).Port
+        Dim offPort = CType(offL.LocalEndpoint, IPEndPoint).Port
+        offL.Stop()
+        Dim strFile = Path.Combine(Path.GetTempPath(), "monitor.profiles." & onPort & ".xml")
+        File.WriteAllText(strFile, "<LISTENERPROFILES>" &
+            "<PROFILE PROFILEID=""A"" PROFILENAME=""Up"" SHORTNAME=""up"" PROFILEENABLED=""True"" SERVICEINSTANCE=""4"" HL7PORTNUMBER=""" & onPort & """/>" &
+            "<PROFILE PROFILEID=""B"" PROFILENAME=""Down"" SHORTNAME=""dn"" PROFILEENABLED=""True"" SERVICEINSTANCE=""4"" HL7PORTNUMBER=""" & offPort & """/>" &
+            "</LISTENERPROFILES>")
+        Try
+            Dim oProfiles As New ListenerProfiles(strFile)
+            Dim tv As New TreeView
+            Assert.True(oProfiles.ReloadFromFile(strFile, tv))
+            Assert.Equal("Service Instance 4", tv.Nodes(0).Text)
+            Assert.Equal(2, tv.Nodes(0).Nodes.Count)
+            Assert.True(oProfiles.TestConnectionState("A"))
+            Assert.True(oProfiles.TestConnectionState("B"))
+            Assert.Equal(ListenerOnlineState.enOnline, oProfiles.GetConnectionState("A"))
+            Assert.Equal(ListenerOnlineState.enOffline, oProfiles.GetConnectionState("B"))
+            Assert.Equal(1, oProfiles.OffLineProfilesTable.Rows.Count)
+            ' Job 2: a changed file is seen and reloaded.
+            Assert.False(oProfiles.ProfilesWereUpdated)
+            File.SetLastWriteTime(strFile, Date.Now.AddMinutes(1))
+            Assert.True(oProfiles.ProfilesWereUpdated)
+        Finally
+            onL.Stop()
+            File.Delete(strFile)
+        End Try
+    End Sub
+End Class
