@@ -40,4 +40,9 @@ INI
 
 export MONO_IOMAP=all
 dotnet build HL7Suite.sln -nologo -v q
-xvfb-run -a dotnet test HL7Suite.sln --no-build -nologo
+# One test project after the other: both use loopback ports.
+rc=0
+for t in tests/CSTests/CSTests.csproj tests/VBTests/VBTests.vbproj; do
+  xvfb-run -a dotnet test "$t" --no-build -nologo || rc=1
+done
+exit $rc

@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.Drawing;
 using System.Drawing.Printing;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using DataConnectionBase;
@@ -9,10 +10,12 @@ using OpenDental;
 using OpenDentBusiness;
 
 namespace Anesthesia {
-	///<summary>Edits the rows of one table in a grid: Save writes the added, changed and deleted rows.</summary>
+	///<summary>Lists the rows of one table; the fields below edit the selected row: Add, Update, Delete.</summary>
 	public class AnesthTableForm : Form {
-		public DataGridView grid = new DataGridView { Dock = DockStyle.Fill };
+		public ListView list = new ListView { Dock = DockStyle.Fill, View = View.Details, FullRowSelect = true, HideSelection = false, MultiSelect = false };
+		public FlowLayoutPanel panelFields = new FlowLayoutPanel { Dock = DockStyle.Bottom };
 		public FlowLayoutPanel panelButtons = new FlowLayoutPanel { Dock = DockStyle.Bottom, Height = 34 };
+		public TextBox[] textFields;
 		public DataTable Table;
 		private readonly string table, key;
 		private readonly string[] columns;
@@ -23,9 +26,24 @@ namespace Anesthesia {
 			this.key = key;
 			this.columns = columns;
 			ClientSize = new Size(760, 360);
-			AddButton("Save", (s, e) => Save());
+			textFields = new TextBox[columns.Length];
+			panelFields.Height = 52 * ((columns.Length + 6) / 7);
+			for (int i = 0; i < columns.Length; i++) {
+				Panel field = new Panel { Size = new Size(100, 46) };
+				field.Controls.Add(new Label { Text = columns[i], Location = new Point(0, 0), Width = 100 });
+				field.Controls.Add(textFields[i] = new TextBox { Location = new Point(0, 20), Width = 95 });
+				panelFields.Controls.Add(field);
+			}
+			AddButton("Add", (s, e) => AddRow());
+			AddButton("Update", (s, e) => UpdateRow());
+			AddButton("Delete", (s, e) => DeleteRow());
 			AddButton("Close", (s, e) => Close());
-			Controls.Add(grid);
+			list.SelectedIndexChanged += (s, e) => {
+				DataRow row = SelectedRow();
+				for (int i = 0; i < columns.Length && row != null; i++) textFields[i].Text = row[columns[i]].ToString();
+			};
+			Controls.Add(list);
+			Controls.Add(panelFields);
 			Controls.Add(panelButtons);
 			Fill();
 		}
@@ -39,42 +57,33 @@ namespace Anesthesia {
 
 		public void Fill() {
 			Table = DataCore.GetTable("SELECT " + key + "," + string.Join(",", columns) + " FROM " + table + " ORDER BY " + key);
-			grid.DataSource = Table;
+			list.Columns.Clear();
+			list.Items.Clear();
+			foreach (DataColumn col in Table.Columns) list.Columns.Add(col.ColumnName, 100);
+			foreach (DataRow row in Table.Rows) list.Items.Add(new ListViewItem(row.ItemArray.Select(v => v.ToString()).ToArray()));
 		}
 
-		///<summary>Returns the number of rows written.</summary>
-		public int Save() {
-			grid.EndEdit();
-			BindingContext[Table].EndCurrentEdit();
-			int count = 0;
-			foreach (DataRow row in Table.Rows) {
-				object[] values = new object[columns.Length + 1];
-				string sets = "", pars = "";
-				for (int i = 0; i < columns.Length; i++) {
-					if (row.RowState != DataRowState.Deleted) values[i] = row[columns[i]] == DBNull.Value ? "" : row[columns[i]];
-					sets += (i > 0 ? "," : "") + columns[i] + "=@p" + i;
-					pars += (i > 0 ? "," : "") + "@p" + i;
-				}
-				if (row.RowState == DataRowState.Added && Array.TrueForAll(values, v => v == null || v.Equals(""))) {
-					continue;//a new row left blank
-				}
-				if (row.RowState == DataRowState.Added) {
-					DataCore.NonQ("INSERT INTO " + table + " (" + string.Join(",", columns) + ") VALUES (" + pars + ")", values);
-				}
-				else if (row.RowState == DataRowState.Modified) {
-					values[columns.Length] = row[key];
-					DataCore.NonQ("UPDATE " + table + " SET " + sets + " WHERE " + key + "=@p" + columns.Length, values);
-				}
-				else if (row.RowState == DataRowState.Deleted) {
-					DataCore.NonQ("DELETE FROM " + table + " WHERE " + key + "=@p0", row[key, DataRowVersion.Original]);
-				}
-				else {
-					continue;
-				}
-				count++;
-			}
+		public DataRow SelectedRow() => list.SelectedIndices.Count == 0 ? null : Table.Rows[list.SelectedIndices[0]];
+
+		private object[] Values(object keyValue) => textFields.Select(t => (object)t.Text).Concat(new[] { keyValue }).ToArray();
+
+		public void AddRow() {
+			DataCore.NonQ("INSERT INTO " + table + " (" + string.Join(",", columns) + ") VALUES ("
+				+ string.Join(",", columns.Select((c, i) => "@p" + i)) + ")", Values(null));
 			Fill();
-			return count;
+		}
+
+		public void UpdateRow() {
+			if (SelectedRow() == null) return;
+			DataCore.NonQ("UPDATE " + table + " SET " + string.Join(",", columns.Select((c, i) => c + "=@p" + i))
+				+ " WHERE " + key + "=@p" + columns.Length, Values(SelectedRow()[key]));
+			Fill();
+		}
+
+		public void DeleteRow() {
+			if (SelectedRow() == null) return;
+			DataCore.NonQ("DELETE FROM " + table + " WHERE " + key + "=@p0", SelectedRow()[key]);
+			Fill();
 		}
 	}
 
@@ -98,7 +107,7 @@ namespace Anesthesia {
 			"AnesthMedName", "AnesthHowSupplied", "QtyOnHand", "DEASchedule", "IsInhalAgent", "Hidden") { }
 	}
 
-	///<summary>Groups of prescriptions (anesthgrouprx); Print prints the selected group for the patient.</summary>
+	///<summary>Groups of prescriptions (anesthgrouprx); Print prints the selected group for the patient on the default printer.</summary>
 	public class FormAnesthPrintGroupRx : AnesthTableForm {
 		private readonly Patient patCur;
 
@@ -108,15 +117,16 @@ namespace Anesthesia {
 			AddButton("Print", (s, e) => { if (Print(false) != null) DialogResult = DialogResult.OK; });
 		}
 
-		///<summary>The printed lines of the selected group (null when none is selected); shown in a preview unless quiet.</summary>
+		///<summary>The printed lines of the selected group (null when none is selected); printed unless quiet.</summary>
 		public string[] Print(bool quiet) {
-			if (grid.CurrentRow == null || !(grid.CurrentRow.DataBoundItem is DataRowView view)) return null;
+			DataRow view = SelectedRow();
+			if (view == null) return null;
 			string[] lines = { "Rx for " + patCur.FName + " " + patCur.LName + "   " + DateTime.Today.ToShortDateString(), "",
 				view["Rx1"].ToString(), view["Rx2"].ToString(), view["Rx3"].ToString(), view["Rx4"].ToString() };
 			if (!quiet) {
 				PrintDocument doc = new PrintDocument();
 				doc.PrintPage += (s, e) => e.Graphics.DrawString(string.Join("\r\n", lines), Font, Brushes.Black, 60, 60);
-				new PrintPreviewDialog { Document = doc }.ShowDialog();
+				doc.Print();
 			}
 			return lines;
 		}
@@ -182,7 +192,7 @@ namespace Anesthesia {
 	///<summary>The vital-sign monitors (anesthvsmdata) and the readings of the anesthetic record (anesthvsdata).
 	///Connect sends the selected monitor a query through MindRayConnector.</summary>
 	public class FormVSMDashboard : AnesthTableForm {
-		public DataGridView gridReadings = new DataGridView { Dock = DockStyle.Bottom, Height = 140, ReadOnly = true };
+		public DataGridView gridReadings = new DataGridView { Dock = DockStyle.Bottom, Height = 140, ReadOnly = true, AllowUserToAddRows = false };
 		public Label labelStatus = new Label { AutoSize = true };
 		private readonly long anestheticRecordNum;
 
@@ -197,7 +207,8 @@ namespace Anesthesia {
 
 		///<summary>Queries the selected monitor; on its accept it is marked in use by this computer.</summary>
 		public bool Connect() {
-			if (grid.CurrentRow == null || !(grid.CurrentRow.DataBoundItem is DataRowView row)) return false;
+			DataRow row = SelectedRow();
+			if (row == null) return false;
 			string ip = row["IPAddress"].ToString().Trim();
 			int port = (int)SIn.Long(row["Port"].ToString().Trim());
 			string now = DateTime.Now.ToString("yyyyMMddHHmmss");
@@ -248,7 +259,7 @@ namespace Anesthesia {
 
 		public FormAnesthPrefs(Patient pat) {
 			Text = "Anesthesia Preferences";
-			ClientSize = new Size(320, 60 + checkSwitches.Length * 24);
+			ClientSize = new Size(320, 70 + checkSwitches.Length * 24);
 			DataTable table = AnestheticQueries.GetPrefs();
 			for (int i = 0; i < checkSwitches.Length; i++) {
 				checkSwitches[i] = new CheckBox { Text = AnesthPreference.Switches[i], Location = new Point(12, 8 + i * 24), Width = 280,

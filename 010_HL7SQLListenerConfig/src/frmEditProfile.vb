@@ -37,7 +37,7 @@ Friend Class frmEditProfile
             nudPort.Value = Math.Max(nudPort.Minimum, Math.Min(nudPort.Maximum, .HL7PortNumber))
             cboServiceInstance.SelectedIndex = Math.Max(0, Math.Min(3, .ServiceInstance - 1))
             txtAPIKeyFile.Text = .APIKeyFile
-            cboAckType.SelectedIndex = CInt(.AckType)
+            cboAckType.SelectedIndex = Math.Max(0, Math.Min(2, CInt(.AckType)))
             txtBOM.Text = .BOMString
             txtEOM.Text = .EOMString
             txtSegmentDelimiter.Text = .SOMString

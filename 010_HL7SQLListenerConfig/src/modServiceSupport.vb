@@ -16,22 +16,26 @@ Module modServiceSupport
     End Function
 
     Public Function RemoveAService(ByVal strExeName As String) As Boolean
-        Return RunInstallUtil(strExeName, "/u ")
+        Return RunInstallUtil(strExeName, "/uninstall ")
     End Function
 
     ''' <summary>
-    ''' Runs InstallUtil from the running framework's folder on the named program and waits for it.
+    ''' Runs InstallUtil from the running framework's folder on the named program in the installation
+    ''' folder and waits for it.
     ''' A missing program or a failed run is shown with InstallUtil's output and returns False.
     ''' </summary>
     Private Function RunInstallUtil(ByVal strExeName As String, ByVal strSwitch As String) As Boolean
         Try
-            Dim strExe As String = (New UltraPortHL7Controller.HL7Utilities).InstallationFolder & strExeName
+            Dim strFolder As String = (New UltraPortHL7Controller.HL7Utilities).InstallationFolder
+            Dim strExe As String = strFolder & strExeName
             If Not File.Exists(strExe) Then
                 MessageBox.Show("Service program not found in the installation folder!" & DoubleNewLine() & strExe, "Error")
                 Return False
             End If
-            Dim strTool As String = Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "InstallUtil.exe")
-            Dim oInfo As New ProcessStartInfo(strTool, strSwitch & DQuote(strExe))
+            Dim strTool As String = Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "installutil.exe")
+            ' The program is named from its own folder: a full path could be read as a switch.
+            Dim oInfo As New ProcessStartInfo(strTool, strSwitch & DQuote(strExeName))
+            oInfo.WorkingDirectory = strFolder
             oInfo.UseShellExecute = False
             oInfo.CreateNoWindow = True
             oInfo.RedirectStandardOutput = True

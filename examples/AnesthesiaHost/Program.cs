@@ -133,16 +133,17 @@ static class Program {
 		Hook(form, "menuItemZoom_Click_bottom");
 	}
 
-	static void Preview(PrintPageEventHandler printPage) {
+	///<summary>Prints one page on the default printer.</summary>
+	static void Print(PrintPageEventHandler printPage) {
 		PrintDocument doc = new PrintDocument();
 		doc.PrintPage += printPage;
-		new PrintPreviewDialog { Document = doc, Width = 800, Height = 600 }.ShowDialog();
+		doc.Print();
 	}
 
 	static void PrintChart() {
 		Patient pat = Patients.GetPat(FormOpenDental.CurPatNum);
 		if (pat == null) return;
-		Preview((s, e) => {
+		Print((s, e) => {
 			string[] text = { "Chart Progress Notes - " + pat.FName + " " + pat.LName };
 			try { plugin.HookMethod(chart, "ControlChart.pd2_PrintPage_middle", pat, e, e.Graphics, text); }
 			catch (Exception ex) { plugin.HookException(ex); }
@@ -157,7 +158,7 @@ static class Program {
 		SheetPrinting sheet = new SheetPrinting();
 		sheet.Fields.Add(new SheetField { FieldName = "pat.nameFL", FieldValue = pat.FName + " " + pat.LName });
 		sheet.Fields.Add(new SheetField { FieldName = "pat.HmPhone", FieldValue = pat.HmPhone });
-		Preview((s, e) => {
+		Print((s, e) => {
 			int y = 60;
 			foreach (SheetField field in sheet.Fields) {
 				Hook(sheet, "SheetPrinting.pd_PrintPage_drawFieldLoop", field);

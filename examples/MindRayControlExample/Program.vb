@@ -12,8 +12,10 @@ Module Program
             Return 2
         End If
         Dim isEdan As Boolean = args(0).ToLower = "edan"
+        ' A full path ending in this system's separator, so the programs start from their own folder.
+        Dim folder As String = IO.Path.GetFullPath(args(1)).TrimEnd("/"c, "\"c) & IO.Path.DirectorySeparatorChar
         Dim c As Object
-        If isEdan Then c = New TORDENEXEdanController(args(1)) Else c = New TORDENEXMindRayController(args(1))
+        If isEdan Then c = New TORDENEXEdanController(folder) Else c = New TORDENEXMindRayController(folder)
         Console.WriteLine("InterfaceIsRunnable: " & c.InterfaceIsRunnable & " " & c.LastError)
         If Not c.InterfaceIsRunnable Then Return 1
         For Each s As String In args.Skip(2)

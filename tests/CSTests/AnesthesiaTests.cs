@@ -116,21 +116,23 @@ namespace CSTests {
 		}
 
 		[Fact]
-		public void TableForms_SaveAddedChangedAndDeletedRows() {
+		public void TableForms_AddUpdateAndDeleteRows() {
 			Reset();
 			foreach (AnesthTableForm f in new AnesthTableForm[] { new FormAnesthLocations(), new FormAnesthProvLocations(),
 				new FormAnesthMedSuppliers(), new FormAnesthMedsInventory(), new FormAnesthPrintGroupRx(null, null, null, Patients.GetPat(1), null) }) {
+				f.Show();
 				int before = f.Table.Rows.Count;
-				f.Table.Rows.Add(f.Table.NewRow());
-				f.Table.Rows[f.Table.Rows.Count - 1][1] = 1;//ProviderNum 1 is in the demo data
-				Assert.Equal(1, f.Save());
+				f.textFields[0].Text = "1";//ProviderNum 1 is in the demo data
+				f.AddRow();
 				Assert.Equal(before + 1, f.Table.Rows.Count);
-				f.Table.Rows[before][1] = 2;
-				f.Save();
+				f.list.Items[before].Selected = true;
+				f.textFields[0].Text = "2";
+				f.UpdateRow();
 				Assert.Equal("2", f.Table.Rows[before][1].ToString());
-				f.Table.Rows[before].Delete();
-				f.Save();
+				f.list.Items[before].Selected = true;
+				f.DeleteRow();
 				Assert.Equal(before, f.Table.Rows.Count);
+				f.Close();
 			}
 		}
 
@@ -144,11 +146,10 @@ namespace CSTests {
 			Assert.Contains("FormAnesthPrintGroupRx", AnswerDialogs(f => f.Close(), () => formA.menuItemAnesthPrintGroupedRxs_Click(null, null)));
 			DataCore.NonQ("INSERT INTO anesthgrouprx (GroupRxName,Rx1,Rx2) VALUES ('Sedation','Triazolam 0.25mg','Ondansetron 4mg')");
 			FormAnesthPrintGroupRx formG = new FormAnesthPrintGroupRx(formA, null, null, Patients.GetPat(1), null);
-			formG.CreateControl();
-			formG.grid.CreateControl();
-			formG.BindingContext[formG.Table].Position = 0;
-			formG.grid.CurrentCell = formG.grid.Rows[0].Cells[1];
+			formG.Show();
+			formG.list.Items[0].Selected = true;
 			Assert.Equal(new[] { "Triazolam 0.25mg", "Ondansetron 4mg" }, formG.Print(true).Skip(2).Take(2));
+			formG.Close();
 		}
 
 		[Fact]
@@ -165,15 +166,16 @@ namespace CSTests {
 			});
 			DataCore.NonQ("INSERT INTO anesthvsmdata (VSMName,IPAddress,Port,Location) VALUES ('Monitor 1','127.0.0.1',@p0,'OR 1')", port.ToString());
 			FormVSMDashboard formV = new FormVSMDashboard("", 5, false);
-			formV.CreateControl();
-			formV.grid.CreateControl();
-			formV.grid.CurrentCell = formV.grid.Rows[0].Cells[1];
+			formV.Show();
+			formV.list.Items[0].Selected = true;
 			Assert.True(formV.Connect());
 			answer.Wait(5000);
 			monitor.Stop();
 			Assert.Equal("1", Scalar("SELECT InUse FROM anesthvsmdata"));
 			Assert.Equal("5", Scalar("SELECT AnestheticRecordNum FROM anesthvsmdata"));
+			formV.list.Items[0].Selected = true;
 			Assert.False(formV.Connect());//nothing listens there now
+			formV.Close();
 		}
 
 		[Fact]
