@@ -15,6 +15,14 @@ Class clsApplicationIsRunning
                 Next
 
             End If
+            ' Under Mono a program runs in the runtime's process (named "mono..."), whose command
+            ' line names the program's .exe.
+            For Each p As Process In Process.GetProcesses()
+                Try
+                    If p.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return True
+                Catch
+                End Try
+            Next
 
             Return False
         Catch
