@@ -269,6 +269,17 @@ namespace CSTests {
 		}
 
 		[Fact]
+		public void ChartRefresh_TimerReloadsTheChartOfTheCurrentPatient() {
+			Plugin plugin = Reset();
+			Prefs("DynChartRefresh");
+			plugin.HookAddCode(Form.ControlChart, "ContrChart.ModuleSelected_end");
+			Assert.True(plugin.runOnce && ContrChartA.timerStarted);
+			FormOpenDental.CurPatNum = 2;
+			ContrChartA.timer_Tick(null, EventArgs.Empty);
+			Assert.Equal(2, Form.ControlChart.PatNum);
+		}
+
+		[Fact]
 		public void Printing_PatientIdInHeaderAndWirelessPhoneOnRx() {
 			Plugin plugin = Reset();
 			Prefs("FixPhoneOnRx");
