@@ -603,6 +603,14 @@ Public Class clsApplicationIsRunning
                     End If
                 Next
             End If
+            ' Under Mono a program runs in the runtime's process (named "mono..."), whose command
+            ' line names the program's .exe.
+            For Each tempProcess In Process.GetProcesses()
+                Try
+                    If tempProcess.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & tempProcess.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return True
+                Catch
+                End Try
+            Next
 
             Return False
         Catch ex As Exception

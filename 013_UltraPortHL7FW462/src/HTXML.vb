@@ -78,7 +78,8 @@ Public Class HTXML
         Return MyDocument.DocumentElement.ChildNodes
     End Function
     Public Function GetChildNodes(oNode As XmlNode) As XmlNodeList
-        Return oNode.ChildNodes
+        ' Child elements only: an element holding just text has none.
+        Return oNode.SelectNodes("*")
     End Function
     Public Function GetChildElements(oNode As XmlNode) As List(Of XmlElement)
         Return oNode.ChildNodes.OfType(Of XmlElement).ToList

@@ -37,10 +37,15 @@ Class SimpleIPSocket
         m_LastActivity = DateAdd(DateInterval.Day, -1, Now()) 'New arrivals are considered inactive.
         m_SocketID = tmp_SocketID 'Identify this class
         m_tmpSocket = tmp_Socket 'Reference the socket we are encapsulating
-        'Start listening for data immediately
+    End Sub
+    ''' <summary>
+    ''' Starts listening for data; the controller calls it once its handlers are attached, so no
+    ''' data arrives before anyone hears it.
+    ''' </summary>
+    Friend Sub BeginReceiving()
         Dim MyState As New StateObject(CInt(oParent.IP_PacketSize))
-        MyState.WorkSocket = tmp_Socket
-        tmp_Socket.BeginReceive(MyState.Buffer, 0, MyState.BufferSize, 0, AddressOf onDataArrival, MyState)
+        MyState.WorkSocket = m_tmpSocket
+        m_tmpSocket.BeginReceive(MyState.Buffer, 0, MyState.BufferSize, 0, AddressOf onDataArrival, MyState)
     End Sub
     Public Sub New(ByVal obParent As SimpleIPListener)
         oParent = obParent

@@ -183,6 +183,7 @@ Friend Class SimpleIPSocketController
         Catch ex As Exception
             RaiseEvent onConnectionReplyError(tmp_Socket.SocketID, ex.Message)
         End Try
+        tmp_Socket.BeginReceiving()
     End Sub
 
     Public Function SendData(ByVal strSocketID As String, ByVal strDataPacket As String) As Boolean

@@ -15,9 +15,9 @@ Imports Xunit
 Public Class EdanTests
     Private Shared ReadOnly Folder As String = New UltraPortHL7Controller.HL7Utilities().InstallationFolder
     Private Shared ReadOnly Ctl As New UltraPortHL7Controller("TEST")
-    ' MSH without applications, an OBX before the OBR (OBX-14 from MSH-7), an OBX after it (from OBR-7).
+    ' MSH without applications, PID-7 all zeros, an OBX before the OBR (OBX-14 from MSH-7), an OBX after it (from OBR-7).
     Private Const Doc As String = "<ORU_R01><MSH><MSH.7><MSH.7.1>20240102030405</MSH.7.1></MSH.7></MSH>" &
-        "<PID><PID.3><PID.3.1>1001</PID.3.1></PID.3></PID><PV1/>" &
+        "<PID><PID.3><PID.3.1>1001</PID.3.1></PID.3><PID.7>00000000</PID.7></PID><PV1/>" &
         "<OBX><OBX.2><OBX.2.1>NM</OBX.2.1></OBX.2><OBX.3><OBX.3.1>HR</OBX.3.1></OBX.3><OBX.5><OBX.5.1>72</OBX.5.1></OBX.5></OBX>" &
         "<OBR><OBR.7><OBR.7.1>20240102030000</OBR.7.1></OBR.7></OBR>" &
         "<OBX><OBX.2><OBX.2.1>NM</OBX.2.1></OBX.2><OBX.3><OBX.3.1>T1</OBX.3.1></OBX.3><OBX.5><OBX.5.1>36.5</OBX.5.1></OBX.5></OBX>" &
@@ -90,6 +90,7 @@ Public Class EdanTests
         Assert.Equal("EDAN", h.MSH_SendingApplication)
         Assert.Equal("UltraPort SQL", h.MSH_ReceivingApplication)
         Assert.Equal("ORU^R01^2.3.1", h.MSH_MessageType & "^" & h.MSH_MessageEvent & "^" & h.MSH_HL7Version)
+        Assert.Equal("", h.GetSegment("PID").Field(7).Value)
         Assert.Equal("20240102030405", h.GetSegment("OBX", 1).Field(14).ComponentValue(1))
         Assert.Equal("20240102030000", h.GetSegment("OBX", 2).Field(14).ComponentValue(1))
 
