@@ -120,7 +120,7 @@ namespace UltraPortMySQLOdbcObjects
 
                 if (iSugg > 512)
                 {
-                    sALTERSt = "ALTER TABLE " + TableName + " ADD " + ColumnName + " longtext Null;";
+                    sALTERSt = "ALTER TABLE " + TableName + " ADD " + ColumnName + (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " Varchar(MAX) Null;" : " longtext Null;");
                 }
                 else
                 {
@@ -156,10 +156,10 @@ namespace UltraPortMySQLOdbcObjects
                 StringBuilder sb = new StringBuilder("");
                 string nl = Environment.NewLine;
 
-                string sALTERSt = "ALTER TABLE " + TableName + " MODIFY COLUMN " + ColumnName;
+                string sALTERSt = "ALTER TABLE " + TableName + (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " ALTER COLUMN " : " MODIFY COLUMN ") + ColumnName;
                 if (iSugg > 512)
                 {
-                    sALTERSt += " longtext NULL;";
+                    sALTERSt += MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " Varchar(MAX) NULL;" : " longtext NULL;";
                 }
                 else
                 {

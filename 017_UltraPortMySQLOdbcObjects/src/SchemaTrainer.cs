@@ -116,7 +116,8 @@ namespace UltraPortMySQLOdbcObjects
             // stays small in the loaded schema until the next refresh.
             if (oColumn.ColumnSize < Int32.MaxValue)
             {//--------------------
-                string sSQl = "ALTER TABLE " + sTable + " MODIFY COLUMN " + oColumn.ColumnName + " longtext NULL;";
+                string sSQl = MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "ALTER TABLE " + sTable + " ALTER COLUMN " + oColumn.ColumnName + " Varchar(MAX) Null;"
+                    : "ALTER TABLE " + sTable + " MODIFY COLUMN " + oColumn.ColumnName + " longtext NULL;";
                 conn.ExecuteSQL(sSQl);
             }
 

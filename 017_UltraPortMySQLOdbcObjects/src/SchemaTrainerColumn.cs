@@ -90,7 +90,7 @@ namespace UltraPortMySQLOdbcObjects
                 string sSQL;
                 if (nSize > 512) // mysql dies when creating varchar, jus the longest value, lets just move it to longtext
                 {
-                    sSQL = "ALTER TABLE " + TableName + " ADD " + ColumnName + " longtext Null;";
+                    sSQL = "ALTER TABLE " + TableName + " ADD " + ColumnName + (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " Varchar(MAX) Null;" : " longtext Null;");
                 }
                 else
                 {
@@ -143,10 +143,10 @@ namespace UltraPortMySQLOdbcObjects
 
                 StringBuilder oSB = new StringBuilder("");
                 string vbCrLf = System.Environment.NewLine;
-                string sSQL = "ALTER TABLE " + TableName + " MODIFY COLUMN " + ColumnName;
+                string sSQL = "ALTER TABLE " + TableName + (MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " ALTER COLUMN " : " MODIFY COLUMN ") + ColumnName;
                 if (nSize > 512) // mysql dies when creating varchar, jus the longest value, lets just move it to longtext
                 {
-                    sSQL += " longtext NULL;";
+                    sSQL += MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? " Varchar(MAX) NULL;" : " longtext NULL;";
                 }
                 else
                 {

@@ -150,7 +150,8 @@ namespace UltraPortMySQLOdbcObjects
                             // is run.
                             if (ErrorMessageColumnSize > 0 && ErrorMessageColumnSize < 5000)
                             {
-                                string sql = "ALTER TABLE " + SchemaPrefix + "_MessageErrors MODIFY COLUMN " + c.ColumnName + " longtext NULL;";
+                                string sql = oParent.MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "ALTER TABLE " + SchemaPrefix + "_MessageErrors ALTER COLUMN " + c.ColumnName + " Varchar(max) NULL;"
+                                    : "ALTER TABLE " + SchemaPrefix + "_MessageErrors MODIFY COLUMN " + c.ColumnName + " longtext NULL;";
                                 if (oParent.conn.ExecuteSQL(sql))
                                 {
                                     // After the widen succeeds, the length is treated as
@@ -447,7 +448,7 @@ namespace UltraPortMySQLOdbcObjects
                 sb.Append(pad + vResponse);
                 for (int i2 = 1; i2 <= 40; i2++)
                 {
-                    vResponse = aSegment + "_F" + i2.ToString() + "_C0 longtext NULL, " + oVB.VBCrLf;
+                    vResponse = aSegment + "_F" + i2.ToString() + (U.MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "_C0 Varchar(max) NULL, " : "_C0 longtext NULL, ") + oVB.VBCrLf;
                     sb.Append(pad + vResponse);
                     vResponse = aSegment + "_F" + i2.ToString() + "_C1 Varchar(25) NULL";
                     // Only the last field omits the trailing comma, so the closing parenthesis
@@ -492,7 +493,7 @@ namespace UltraPortMySQLOdbcObjects
                 sb.Append(pad + vResponse);
                 for (int i2 = 41; i2 <= 60; i2++)
                 {
-                    vResponse = aSegment + "_F" + i2.ToString() + "_C0 longtext NULL, " + oVB.VBCrLf;
+                    vResponse = aSegment + "_F" + i2.ToString() + (U.MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "_C0 Varchar(max) NULL, " : "_C0 longtext NULL, ") + oVB.VBCrLf;
                     sb.Append(pad + vResponse);
                     vResponse = aSegment + "_F" + i2.ToString() + "_C1 Varchar(25) NULL";
                     if (i2 < 60)
@@ -538,7 +539,7 @@ namespace UltraPortMySQLOdbcObjects
                 sb.Append(pad + vResponse);
                 for (int i2 = 41; i2 <= 60; i2++)
                 {
-                    vResponse = aSegment + "_F" + i2.ToString() + "_C0 longtext NULL, " + oVB.VBCrLf;
+                    vResponse = aSegment + "_F" + i2.ToString() + (U.MyKey.APIPlatform == SQLAPIKeyPlatform.SAP_MSSQLServerODBC ? "_C0 Varchar(max) NULL, " : "_C0 longtext NULL, ") + oVB.VBCrLf;
                     sb.Append(pad + vResponse);
                     vResponse = aSegment + "_F" + i2.ToString() + "_C1 Varchar(25) NULL";
                     if (i2 < 60)

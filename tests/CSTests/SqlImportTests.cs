@@ -153,6 +153,22 @@ namespace CSTests
         }
 
         [Fact]
+        public void SqlServerOdbcTrainingSuggestsTSql()
+        {
+            var key = Set(BehindTheCheck(new MS2.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
+            var asm = typeof(MS2.SQLSchemaAPIKey).Assembly;
+            var trainer = New(asm.GetType("UltraPortMSSQLOdbcObjects.SchemaTrainer"), key, Adt, key.NewEncoder());
+            ((SortedList<string, string>)trainer.GetType().GetField("MissingSegmentTables", Any).GetValue(trainer)).Add("ZZZ", "ZZZ");
+            var table = New(asm.GetType("UltraPortMSSQLOdbcObjects.UPSTable"), null, "T15_Segment_PID_A");
+            var column = Set(New(asm.GetType("UltraPortMSSQLOdbcObjects.SchemaTrainerColumn"), key, table, "PID_F9_C0"),
+                ("Exists", true), ("Value", new string('x', 600)), ("SuggestedSize", 610L));
+            ((System.Collections.IDictionary)trainer.GetType().GetField("MessageDataColumns", Any).GetValue(trainer)).Add("C", column);
+            var results = (MS2.SchemaTrainingResults)New(typeof(MS2.SchemaTrainingResults), trainer, false);
+            Assert.Contains("ZZZ_F40_C0 Varchar(max) NULL", results.AddSegmentSuggestions[0]);
+            Assert.Contains("ALTER TABLE T15_Segment_PID_A ALTER COLUMN PID_F9_C0 Varchar(MAX) NULL;", results.AlterColumnSuggestions[0]);
+        }
+
+        [Fact]
         public void HtmlReportsOnSegmentsAndDataTypes()
         {
             var key = SqlServerKey();
