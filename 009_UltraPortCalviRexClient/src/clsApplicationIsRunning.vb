@@ -15,14 +15,7 @@ Class clsApplicationIsRunning
                 Next
 
             End If
-            ' Under Mono a program runs in the runtime's process (named "mono..."), whose command
-            ' line names the program's .exe.
-            For Each p As Process In Process.GetProcesses()
-                Try
-                    If p.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return True
-                Catch
-                End Try
-            Next
+            If MonoProcess(ApplicationName) IsNot Nothing Then Return True
 
             Return False
         Catch
@@ -31,4 +24,17 @@ Class clsApplicationIsRunning
     End Function
 
  
+    ''' <summary>
+    ''' Under Mono a program runs in the runtime's process (named "mono..."), whose command line
+    ''' names the program's .exe. Nothing when no such process runs.
+    ''' </summary>
+    Public Shared Function MonoProcess(ApplicationName As String) As Process
+        For Each p As Process In Process.GetProcesses()
+            Try
+                If p.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return p
+            Catch
+            End Try
+        Next
+        Return Nothing
+    End Function
 End Class
