@@ -387,7 +387,7 @@ Public Class MainWin
             ' 25 ms, because Kill returns before the process has exited.
             Dim TimeOut As DateTime = Now.AddSeconds(1.5)
             Do While Now < TimeOut
-                Call If(System.Diagnostics.Process.GetProcessesByName(ClientApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ClientApplicationName)).Kill()
+                UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ClientApplicationName).Kill()
                 MyUtilities.BlockAndWaitFor(25)
                 If ClientIsRunning() = False Then Return True
             Loop

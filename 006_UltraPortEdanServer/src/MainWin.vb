@@ -380,7 +380,7 @@ Public Class MainWin
             End If
             Dim tillTime As DateTime = Now.AddSeconds(1.5)
             Do While Now < tillTime
-                Call If(Process.GetProcessesByName(ClientApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ClientApplicationName)).Kill()
+                UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ClientApplicationName).Kill()
                 MyUtilities.BlockAndWaitFor(25)
                 If ClientIsRunning() = False Then
                     Return True

@@ -15,7 +15,7 @@ Class clsApplicationIsRunning
                 Next
 
             End If
-            If MonoProcess(ApplicationName) IsNot Nothing Then Return True
+            If UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ApplicationName) IsNot Nothing Then Return True
 
             Return False
         Catch
@@ -24,17 +24,4 @@ Class clsApplicationIsRunning
     End Function
 
  
-    ''' <summary>
-    ''' Under Mono a program runs in the runtime's process (named "mono..."), whose command line
-    ''' names the program's .exe. Nothing when no such process runs.
-    ''' </summary>
-    Public Shared Function MonoProcess(ApplicationName As String) As Process
-        For Each p As Process In Process.GetProcesses()
-            Try
-                If p.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return p
-            Catch
-            End Try
-        Next
-        Return Nothing
-    End Function
 End Class

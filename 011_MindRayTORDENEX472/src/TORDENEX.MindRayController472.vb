@@ -410,7 +410,7 @@ Public Class TORDENEXMindRayController
                 If (Not ServerIsRunning) Then
                     Exit Do
                 End If
-                Call If(System.Diagnostics.Process.GetProcessesByName(ServerApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ServerApplicationName)).Kill()
+                UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ServerApplicationName).Kill()
                 MyUtils.BlockAndWaitFor(25)
             Loop
 
@@ -423,7 +423,7 @@ Public Class TORDENEXMindRayController
                     If (Not ClientIsRunning) Then
                         Exit Do
                     End If
-                    Call If(System.Diagnostics.Process.GetProcessesByName(ClientApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ClientApplicationName)).Kill()
+                    UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ClientApplicationName).Kill()
                     MyUtils.BlockAndWaitFor(25)
                 Loop
             End If
@@ -706,25 +706,12 @@ Friend Class clsApplicationIsRunning
                     End If
                 Next
             End If
-            If MonoProcess(ApplicationName) IsNot Nothing Then Return True
+            If UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ApplicationName) IsNot Nothing Then Return True
             Return False
         Catch ex As Exception
             ' Any failure while listing processes is reported as not running.
             Return False
         End Try
-    End Function
-    ''' <summary>
-    ''' Under Mono a program runs in the runtime's process (named "mono..."), whose command line
-    ''' names the program's .exe. Nothing when no such process runs.
-    ''' </summary>
-    Public Shared Function MonoProcess(ApplicationName As String) As Process
-        For Each p As Process In Process.GetProcesses()
-            Try
-                If p.ProcessName.StartsWith("mono") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) IO.Path.GetFileName(a).ToUpper = ApplicationName.ToUpper & ".EXE") Then Return p
-            Catch
-            End Try
-        Next
-        Return Nothing
     End Function
 End Class
 #End Region

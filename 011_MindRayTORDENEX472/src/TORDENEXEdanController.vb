@@ -358,7 +358,7 @@ Public Class TORDENEXEdanController
             dteEndTime = Now.AddSeconds(1.5)
             While Now < dteEndTime
                 If ServerIsRunning = False Then Exit While
-                Call If(Process.GetProcessesByName(ServerApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ServerApplicationName)).Kill()
+                UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ServerApplicationName).Kill()
                 MyUtils.BlockAndWaitFor(25)
             End While
             ' The client is also force-killed once the server is down or the kill time has run
@@ -367,7 +367,7 @@ Public Class TORDENEXEdanController
                 dteEndTime = Now.AddSeconds(1.5)
                 While Now < dteEndTime
                     If ClientIsRunning = False Then Exit While
-                    Call If(Process.GetProcessesByName(ClientApplicationName).FirstOrDefault, clsApplicationIsRunning.MonoProcess(ClientApplicationName)).Kill()
+                    UltraPortHL7Controller.HL7Utilities.FindProgramProcess(ClientApplicationName).Kill()
                     MyUtils.BlockAndWaitFor(25)
                 End While
             End If

@@ -245,6 +245,22 @@ Public Class UltraPortHL7Controller
         Public Function OpenComputerManager() As Boolean
             Return OpenAnyFileOrURL("compmgmt.msc", "")
         End Function
+        ''' <summary>
+        ''' The running process of a program, by its name without extension. Under Mono every program
+        ''' runs in the runtime's process (named "mono..."), whose command line names the program's
+        ''' .exe. Nothing when none runs.
+        ''' </summary>
+        Public Shared Function FindProgramProcess(strProgramName As String) As Process
+            Dim oProcess As Process = Process.GetProcessesByName(strProgramName).FirstOrDefault
+            If oProcess IsNot Nothing Then Return oProcess
+            For Each p As Process In Process.GetProcesses()
+                Try
+                    If p.ProcessName.StartsWith("mono") AndAlso File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Skip(1).Any(Function(a) Path.GetFileName(a).ToUpper = strProgramName.ToUpper & ".EXE") Then Return p
+                Catch ex As Exception
+                End Try
+            Next
+            Return Nothing
+        End Function
         Public Function PingIPAddressOrDeviceOrWebsite(strHost As String, nTimeOutMilliseconds As Integer) As Boolean
             Try
                 Using oPing As New NetworkInformation.Ping
