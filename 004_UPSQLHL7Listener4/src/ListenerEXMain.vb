@@ -24,6 +24,7 @@ Module ListenerEXMain
     ''' </summary>
     Public Function CreateAFolder(ByVal strFolderName As String) As Boolean
         Try
+            strFolderName = PlatformPath(strFolderName)
             'Check if the folder exists
             If System.IO.Directory.Exists(strFolderName) Then
                 Return True

@@ -274,6 +274,7 @@ errHand:
         IsFolder = False
         Try
             If Len(strFolderName) = 0 Then Exit Function
+            strFolderName = PlatformPath(strFolderName)
             With My.Computer.FileSystem
                 If .DirectoryExists(strFolderName) = True Then
                     IsFolder = True
@@ -296,10 +297,18 @@ errHand:
         Try
             If Len(strFileName) = 0 Then Exit Function
             With My.Computer.FileSystem
-                IsFile = .FileExists(strFileName)
+                IsFile = .FileExists(PlatformPath(strFileName))
             End With
         Catch
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The path with each "\" as this platform's separator: the same path on Windows. Mono finds
+    ''' a relative path such as "Logs\" only this way.
+    ''' </summary>
+    Public Function PlatformPath(ByVal strPath As String) As String
+        Return Replace(strPath, "\", Path.DirectorySeparatorChar)
     End Function
 
     Public Function AddBackSlash(ByVal strPath As String) As String

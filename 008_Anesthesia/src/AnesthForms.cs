@@ -67,23 +67,31 @@ namespace Anesthesia {
 
 		private object[] Values(object keyValue) => textFields.Select(t => (object)t.Text).Concat(new[] { keyValue }).ToArray();
 
-		public void AddRow() {
-			DataCore.NonQ("INSERT INTO " + table + " (" + string.Join(",", columns) + ") VALUES ("
-				+ string.Join(",", columns.Select((c, i) => "@p" + i)) + ")", Values(null));
+		///<summary>Runs the change and lists the table again; a change the database refuses is shown, and the form stays open.</summary>
+		private void Save(string command, params object[] values) {
+			try {
+				DataCore.NonQ(command, values);
+			}
+			catch (Exception ex) {
+				MessageBox.Show(Lan.g(this, ex.Message));
+			}
 			Fill();
+		}
+
+		public void AddRow() {
+			Save("INSERT INTO " + table + " (" + string.Join(",", columns) + ") VALUES ("
+				+ string.Join(",", columns.Select((c, i) => "@p" + i)) + ")", Values(null));
 		}
 
 		public void UpdateRow() {
 			if (SelectedRow() == null) return;
-			DataCore.NonQ("UPDATE " + table + " SET " + string.Join(",", columns.Select((c, i) => c + "=@p" + i))
+			Save("UPDATE " + table + " SET " + string.Join(",", columns.Select((c, i) => c + "=@p" + i))
 				+ " WHERE " + key + "=@p" + columns.Length, Values(SelectedRow()[key]));
-			Fill();
 		}
 
 		public void DeleteRow() {
 			if (SelectedRow() == null) return;
-			DataCore.NonQ("DELETE FROM " + table + " WHERE " + key + "=@p0", SelectedRow()[key]);
-			Fill();
+			Save("DELETE FROM " + table + " WHERE " + key + "=@p0", SelectedRow()[key]);
 		}
 	}
 

@@ -815,7 +815,7 @@ namespace Anesthesia {
       string noteBefore = beforeDelim;
       string noteAfter = afterDelim;
 
-      Regex UR = new Regex("^[a-jA-JASBSCSDSESFSGSHSISJS]*$");
+      Regex UR = new Regex("^([a-jA-J]S?)*$");
       Regex LL = new Regex("^[k-tK-TKSLSMSNSOSPSQSRSSSTS]*$");
       if (procCur.ToothNum != string.Empty) {
         if (UR.IsMatch(procCur.ToothNum)) {
@@ -888,7 +888,7 @@ namespace Anesthesia {
       }
       string noteBefore = beforeDelim;
       string noteAfter = afterDelim;
-      Regex UR = new Regex("^[a-jA-JASBSCSDSESFSGSHSISJS]*$");
+      Regex UR = new Regex("^([a-jA-J]S?)*$");
       Regex LL = new Regex("^[k-tK-TKSLSMSNSOSPSQSRSSSTS]*$");
       if (procCur.ToothNum != string.Empty) {
         if (UR.IsMatch(procCur.ToothNum)) {

@@ -164,7 +164,7 @@ namespace Anesthesia {
 			string a=afterDelim;
 			// The letter patterns are tested before the numeric branches because Convert.ToInt64
 			// throws on letters.
-			var toothNumBefore=new Regex("^[a-jA-JASBSCSDSESFSGSHSISJS]*$");//Tooth numbers are from a-j.
+			var toothNumBefore=new Regex("^([a-jA-J]S?)*$");//Tooth numbers are from a-j.
 			var toothNumAfter=new Regex("^[k-tK-TKSLSMSNSOSPSQSRSSSTS]*$");//Tooth numbers are from k-t.
 			if(procCur.ToothNum != "") {
 				if(toothNumBefore.IsMatch(procCur.ToothNum)) {

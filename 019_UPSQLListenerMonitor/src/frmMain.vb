@@ -126,7 +126,7 @@ Public Class frmMain
             With MyProfilesObject
                 If .KeepTrafficLog = True Then
                     txtLogFolder.Text = .TrafficLogFolder
-                    If IO.Directory.Exists(.TrafficLogFolder) = True Then
+                    If IsFolder(.TrafficLogFolder) = True Then
                         txtLogFolder.ForeColor = Color.Black
                         Label14.Visible = True
                         lblLastTraffic.Visible = True
@@ -299,7 +299,7 @@ Public Class frmMain
                 End If
                 ' Today's log is the file the listener writes: TrafficLogFolder & Stats_LogFileTitle
                 ' ("Traffic.<short name>.yyyyMMdd.txt"). The folder must end with a path separator.
-                Dim cF As String = cP.Stats_LogFileName
+                Dim cF As String = PlatformPath(cP.Stats_LogFileName)
                 If IsFile(cF) = False Then
                     lblLastTraffic.Text = "No listener traffic today"
                 Else
@@ -442,7 +442,7 @@ Public Class frmMain
             End If
             ' Must match the name pattern in RefreshSelectedDetails. lblShortName is the profile
             ' currently shown.
-            MyFileName = MyFolder & "Traffic." & lblShortName.Text & "." & Date.Now.ToString("yyyyMMdd") & ".txt"
+            MyFileName = PlatformPath(MyFolder & "Traffic." & lblShortName.Text & "." & Date.Now.ToString("yyyyMMdd") & ".txt")
             If IsFile(MyFileName) = False Then
                 MessageBox.Show("There is no Traffic Log for today. Either there have been no messages received or it has been deleted.", "File Not Found", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return

@@ -42,7 +42,7 @@ namespace CSTests {
 		///optionally converted (Host set) and the main form loaded (Load_end).</summary>
 		static Plugin Reset(bool convert = true) {
 			string tables = string.Join(",", DataCore.GetTable("SHOW TABLES").Rows.Cast<DataRow>().Select(r => "`" + r[0] + "`"));
-			if (tables != "") DataCore.NonQ("SET FOREIGN_KEY_CHECKS=0; DROP TABLE " + tables);
+			if (tables != "") DataCore.NonQ("SET FOREIGN_KEY_CHECKS=0; DROP TABLE " + tables + "; SET FOREIGN_KEY_CHECKS=1");
 			RunScript("stubs/dental-host/host-schema.sql");
 			RunScript("008_Anesthesia/src/AnesthesiaBaseTables.sql");
 			RunScript("examples/AnesthesiaHost/demo-data.sql");
@@ -137,6 +137,25 @@ namespace CSTests {
 		}
 
 		[Fact]
+		public void TableForms_DatabaseRefusalIsShownAndTheFormStaysOpen() {
+			Reset();
+			FormAnesthProvLocations f = new FormAnesthProvLocations();
+			f.Show();
+			f.textFields[0].Text = "99";//no such provider: the foreign key refuses the row
+			f.textFields[1].Text = "1";
+			Assert.Equal("MessageBoxForm;", AnswerDialogs(d => d.Close(), f.AddRow));
+			Assert.Equal(0, f.Table.Rows.Count);
+			f.textFields[0].Text = "1";
+			f.AddRow();
+			f.list.Items[0].Selected = true;
+			f.textFields[0].Text = "";
+			Assert.Equal("MessageBoxForm;", AnswerDialogs(d => d.Close(), f.UpdateRow));
+			Assert.Equal("1", Scalar("SELECT ProviderNum FROM anesthprovider"));
+			Assert.True(f.Visible);
+			f.Close();
+		}
+
+		[Fact]
 		public void GroupedRx_NeedsRxCreateAndPrintsTheGroup() {
 			Reset();
 			FormOpenDentalA formA = new FormOpenDentalA();
@@ -217,6 +236,7 @@ namespace CSTests {
 			Plugin plugin = Reset();
 			Prefs("SplitNotes");
 			Procedure upper = Procedures.GetOneProc(1, true), lower = Procedures.GetOneProc(2, true);
+			lower.ToothNum = "S";//a lower primary tooth, not a supernumerary upper one
 			plugin.HookAddCode(Form.ControlChart, "ContrChart.menuItemSetComplete_Click_procLoop", upper, upper.Copy());
 			Assert.Equal("Upper: N2O 30%", Scalar("SELECT Note FROM procedurelog WHERE ProcNum=1"));
 			ODtextBox textNotes = new ODtextBox();
@@ -224,8 +244,13 @@ namespace CSTests {
 			Assert.Equal("Lower: N2O 40%", textNotes.Text);
 			Procedure inAppt = Procedures.GetOneProc(1, true);
 			inAppt.Note = "";
+			inAppt.ToothNum = "AS";
 			plugin.HookAddCode(new Procedures(), "Procedures.SetCompleteInAppt_procLoop", inAppt, inAppt.Copy());
 			Assert.Equal("Upper: N2O 30%", inAppt.Note);
+			inAppt.Note = "";
+			inAppt.ToothNum = "S";
+			plugin.HookAddCode(new Procedures(), "Procedures.SetCompleteInAppt_procLoop", inAppt, inAppt.Copy());
+			Assert.Equal("Lower: N2O 40%", inAppt.Note);
 		}
 
 		[Fact]

@@ -41,4 +41,28 @@ Public Class MonitorTests
             File.Delete(strFile)
         End Try
     End Sub
+
+    ' Job 3: today's traffic log of a profile whose folder is the relative "Logs\", as the listener writes it.
+    <Fact>
+    Public Sub TodaysTrafficLogIsFoundInTheRelativeLogsFolder()
+        Dim strProfiles = New UltraPortHL7FW462.UltraPortHL7Controller.HL7Utilities().InstallationFolder & "HL7SQL.Listener.Profiles.xml"
+        File.WriteAllText(strProfiles, "<LISTENERPROFILES KEEPTRAFFICLOG=""True"" TRAFFICLOGFOLDER=""Logs\"">" &
+            "<PROFILE PROFILEID=""T"" PROFILENAME=""Today"" SHORTNAME=""td"" PROFILEENABLED=""True"" SERVICEINSTANCE=""4"" HL7PORTNUMBER=""1""/></LISTENERPROFILES>")
+        Dim strOldFolder = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "monitor-" & Guid.NewGuid.ToString("N"))).FullName
+        Try
+            Directory.CreateDirectory("Logs")
+            File.WriteAllText(Path.Combine("Logs", "Traffic.td." & Date.Now.ToString("yyyyMMdd") & ".txt"), "line 1" & vbCrLf & "line 2" & vbCrLf)
+            Using frm As New frmMain
+                frm.Show()
+                frm.btnRefresh.PerformClick()
+                Assert.StartsWith("Traffic last received at ", frm.lblLastTraffic.Text)
+                Assert.EndsWith("(2 items)", frm.lblLastTraffic.Text)
+                Assert.True(frm.Button3.Enabled)
+            End Using
+        Finally
+            Environment.CurrentDirectory = strOldFolder
+            File.Delete(strProfiles)
+        End Try
+    End Sub
 End Class
