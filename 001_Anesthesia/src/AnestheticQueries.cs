@@ -13,7 +13,7 @@ namespace Anesthesia {
     public class AnestheticQueries {
         public static DataTable bindAnesthMedName(long locationNum) {
             if (RemotingClient.RemotingRole == RemotingRole.ClientWeb) {
-                return Meth.GetTable(MethodBase.GetCurrentMethod());
+                return Meth.GetTable(MethodBase.GetCurrentMethod(),locationNum);
             }
             // Only non-inhaled, non-hidden drugs stocked at the given location are listed, sorted
             // by name for the dropdown.
