@@ -1050,7 +1050,7 @@ namespace Anesthesia
                 }
                 if (procCur.ToothNum == string.Empty) {
                     Procedures.Update(procCur, procOld);
-                    textNotes.Text = newProc.Note;
+                    textNotes.Text = procCur.Note;
                     return;
                 }
             }
@@ -1306,7 +1306,7 @@ namespace Anesthesia
         public void menuItemAnesthesia_Click(object sender, System.EventArgs e) {
             Cursor.Current = Cursors.Default;
 
-            RefreshMenuItems(sender, PatCur.PatNum);
+            RefreshMenuItems(sender, OpenDental.FormOpenDental.CurPatNum);
         }
 		
 		/// <summary>
@@ -1391,7 +1391,7 @@ namespace Anesthesia
         public static void RemoveMenuItem(MenuItem subMenuItem) {
             int testTotalSubMenuItems = totalSubMenuItems;
             if (isStartingUp == false) {
-                if (AnesthPrefs.GetAddBackupMenuItem() == false) {
+                if (AnesthPrefs.GetAddBackupMenuItem() == false && runOnce) {
                     while (testTotalSubMenuItems == totalSubMenuItems) {
                         try {
                             subMenuItem.MenuItems.RemoveAt(totalSubMenuItems - 1);
