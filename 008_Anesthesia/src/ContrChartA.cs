@@ -208,14 +208,13 @@ namespace Anesthesia {
             }//end of for loop.
         }
 
-        //Deletes the tooth initials of the procedure's tooth, e.g. the missing tooth graphic.
+        //Deletes the missing tooth graphic of the procedure's tooth.
         public static void RevertMissingToothGraphic(object sender, Procedure procCur) {
             try {
-                // Removes every tooth initial for this patient and tooth, not only the
-                // missing-tooth mark. Failures are swallowed, so the status change still goes
-                // ahead.
-                string command = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "'";
-                DataCore.NonQ(command);
+                // Removes only the missing-tooth mark for this patient and tooth. Failures are
+                // swallowed, so the status change still goes ahead.
+                string command = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "' AND InitialType = @p0";
+                DataCore.NonQ(command, (int)ToothInitialType.Missing);
             }
             catch {
                 //Nothing to see here
