@@ -451,11 +451,17 @@ namespace Anesthesia {
 							HL7Format INT(11),
 							SegmentCount INT(11),
 							MessageSize INT(11),
-							HL7Message CHAR,
+							HL7Message LONGTEXT,
 							PRIMARY KEY (MessageID),
 							INDEX (MsgControl, PartnerAPP)
 							)";
 			DataCore.GetTable(command);
+			try {
+				command="ALTER TABLE anes_hl7data MODIFY HL7Message LONGTEXT";
+				DataCore.GetTable(command);
+			}
+			catch {
+			}
 			To7_9_8();
 		}//end To7_9_4 method
 
@@ -807,10 +813,10 @@ namespace Anesthesia {
 					ListAnesthMedsIntake[i]=new AnesthMedsIntake();
 					ListAnesthMedsIntake[i].LocationNum=SIn.Long(dtblIntake.Rows[i][6].ToString(),true);
 					if(ListAnesthMedsIntake[i].LocationNum == 0) {
-						// This sets every intake row, not just the row being checked. One zero row
-						// is enough to move all intake to location 1, and any repeat runs are
+						// This sets every intake row that has no location. One zero row is enough
+						// to move all such intake to location 1, and any repeat runs are
 						// redundant but harmless.
-						command="UPDATE anesthmedsintake SET LocationNum = 1";
+						command="UPDATE anesthmedsintake SET LocationNum = 1 WHERE LocationNum = 0";
 						DataCore.GetTable(command);
 					}
 				}//end i
@@ -884,6 +890,12 @@ namespace Anesthesia {
 			// having created it.
 			string command=@"CREATE TABLE IF NOT EXISTS aaa_hl7data LIKE anes_hl7data";
 			DataCore.GetTable(command);
+			try {
+				command="ALTER TABLE aaa_hl7data MODIFY HL7Message LONGTEXT";
+				DataCore.GetTable(command);
+			}
+			catch {
+			}
 			try {
 				command=@"SELECT Hidden FROM anesthlocation";
 				DataCore.GetTable(command);
