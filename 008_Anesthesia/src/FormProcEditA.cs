@@ -148,11 +148,11 @@ namespace Anesthesia {
 					afterDelim=substrings[1];
 				}
 				catch { }
-				// With no tooth number, pr refers to procOld, so the old note is what gets shown
+				// With no tooth number, the default note just fetched is what gets shown
 				// and returned.
 				if(procCur.ToothNum == string.Empty) {
 					Procedures.Update(procCur,procOld);
-					textNotes.Text = pr.Note;
+					textNotes.Text = procCur.Note;
 					return textNotes.Text;
 				}
 			}
