@@ -83,7 +83,7 @@ namespace SchemaEngineAPI
 
         public HL7MessageEncoder NewEncoder()
         {
-            if (this.VendorDefinition.IsLoaded) return this.VendorDefinition.VendorMessageEncoder;
+            if (this.VendorDefinition != null && this.VendorDefinition.IsLoaded) return this.VendorDefinition.VendorMessageEncoder;
 
             return new HL7MessageEncoder(this);
         }
