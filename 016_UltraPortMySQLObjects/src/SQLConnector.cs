@@ -127,6 +127,7 @@ namespace UltraPortMySQLObjects
 					else
 					{
 						string msg = "SQL Connector Error(s):" + oErrors.ToString();
+						LastException.SetException(msg,"Validate()",32001);
 						return false;
 					}
 				}
@@ -444,7 +445,7 @@ namespace UltraPortMySQLObjects
 							// The error is set after CloseConnection for the same reason: setting
 							// it first would be wiped by the close.
 							RecordsAffectedByLastSQL = 0;
-							transaction.Rollback();
+							try { transaction.Rollback(); } catch { }
 							this.CloseConnection();
 							LastException.SetException(ex.Message,"RunTransaction()",411033);
 							return false;
@@ -462,7 +463,7 @@ namespace UltraPortMySQLObjects
 					// roll back. This path leaves the connection open.
 					if(transBegan)
 					{
-						transaction.Rollback();
+						try { transaction.Rollback(); } catch { }
 					}
 					return false;
 				}
@@ -606,12 +607,14 @@ namespace UltraPortMySQLObjects
 						string tbName = queryItems[x].TableName;
 						DataTable dt = new DataTable(tbName);
 						oRetData.Tables.Add(dt);
-						// FillSchema runs the batch once per table to read column rules such as
-						// nullability, so this option costs extra round trips.
-						if(fillSchema)
-						{
-							oAdp.FillSchema(dt, SchemaType.Source);
-						}
+						oAdp.TableMappings.Add(x == 0 ? "Table" : "Table" + x.ToString(), dt.TableName);
+					}
+
+					// FillSchema runs the batch an extra time to read column rules such as
+					// nullability, so this option costs an extra round trip.
+					if(fillSchema)
+					{
+						oAdp.FillSchema(oRetData, SchemaType.Mapped);
 					}
 
 					
@@ -653,7 +656,7 @@ namespace UltraPortMySQLObjects
 					DataTable dt = new DataTable(sTableName);
 					oRet.Tables.Add(dt);
 					oAdp.FillSchema(dt, SchemaType.Source);
-					oAdp.Fill(oRet);
+					oAdp.Fill(oRet, sTableName);
 					return oRet;
 			}
 			catch(Exception ex)
