@@ -196,12 +196,16 @@ namespace UltraPortMySQLOdbcObjects
                 // ItemSize comes from FAMapMetric, so the length read depends on how that type
                 // derives size from the start and end positions.
                 byte[] buff = new byte[oMet.ItemSize];
-                this.MyFS.Read(buff, 0, (int)oMet.ItemSize);
+                int iRead = 0;
+                int iCount;
+                while (iRead < buff.Length && (iCount = this.MyFS.Read(buff, iRead, buff.Length - iRead)) > 0)
+                {
+                    iRead += iCount;
+                }
                 ClearErrors();
-                // Bytes are decoded with the system ANSI code page (Encoding.Default), the same as
-                // ReadBlock, so character offsets match byte offsets only for single-byte code
-                // pages.
-                return Encoding.Default.GetString(buff);
+                // The positions are byte offsets (see ReadBlock); the message's bytes are decoded
+                // with the system code page (Encoding.Default).
+                return Encoding.Default.GetString(buff, 0, iRead);
             }
             catch (Exception EX)
             {
@@ -531,13 +535,18 @@ namespace UltraPortMySQLOdbcObjects
 
                 // otherwise we go ahead with the read.
                 byte[] buffer = new byte[bLeft];
-                // The Read return value is not checked, so on a short read the rest of the buffer
-                // stays zero bytes and is still decoded.
-                MyFS.Read(buffer, 0, (int)bLeft);
+                int iRead = 0;
+                int iCount;
+                while (iRead < buffer.Length && (iCount = MyFS.Read(buffer, iRead, buffer.Length - iRead)) > 0)
+                {
+                    iRead += iCount;
+                }
 
 
-                // Return the encoded string
-                return Encoding.Default.GetString(buffer);
+                // Only the bytes read are decoded, one character per byte (ISO-8859-1), so an
+                // index in the block is a byte offset in the file. The marker and the delimiters
+                // searched for are ASCII, the same in the system code page.
+                return Encoding.GetEncoding(28591).GetString(buffer, 0, iRead);
             }
             catch (Exception EX)
             {
