@@ -37,19 +37,19 @@ namespace UltraPortMySQLOdbcObjects {
         private DateTime _dateValue = DateTime.Now;
 
         /// <summary>
-        /// BaseUtcOffset is the zone's standard offset, so daylight saving time is not applied.
-        /// UTC-5 gives "-0500" and UTC+5:30 gives "+0530", with the sign on positive values added
+        /// The offset in effect at DateValue is used, so daylight saving time is applied.
+        /// UTC-5 gives "-0500" and UTC+5:30 gives "+0530", with the sign added
         /// by hand.
         /// </summary>
         public string HL7TimeZoneOffset {
             get {
                 //Returns The Timezone Offset From UTC. Formatted As: -0500
-                TimeSpan tSpan = TimeZoneInfo.Local.BaseUtcOffset;
-                string sSign = "";
+                TimeSpan tSpan = TimeZoneInfo.Local.GetUtcOffset(_dateValue);
+                string sSign = "-";
                 if (tSpan.TotalMinutes >= 0) {
                     sSign = "+";
                 }
-                return String.Format("{0}{1:00}{2:00}", sSign, tSpan.Hours, tSpan.Minutes);
+                return String.Format("{0}{1:00}{2:00}", sSign, Math.Abs(tSpan.Hours), Math.Abs(tSpan.Minutes));
             }
         }
         internal HL7DateConverter(SQLSchemaAPIKey oKey) {
@@ -147,8 +147,8 @@ namespace UltraPortMySQLOdbcObjects {
             //!           Initialized[2020-10-24 12h00m53s]
             //!******************************************************************
             oVB = new VBFunctions();
-            // This stores the raw text in _hl7DateString, but the parameterless CarveOutDateString
-            // below reads _stringValue.
+            // This stores the raw text in _hl7DateString, and CarveOutDateString below is given
+            // the same text.
             _hl7DateString = hl7DateString;
 
             //Reset To Current Datetime Since Empty...
@@ -157,11 +157,11 @@ namespace UltraPortMySQLOdbcObjects {
                 return;
             }
 
-            string s = CarveOutDateString();
+            string s = CarveOutDateString(hl7DateString);
             if (s.Length == 0) {
                 return;
             }
-            ConvertToDate(s);
+            ConvertToDate(hl7DateString);
         }
 
         internal HL7DateConverter(VBFunctions ovb) {
@@ -232,11 +232,11 @@ namespace UltraPortMySQLOdbcObjects {
                 return;
             }
 
-            string s = CarveOutDateString();
+            string s = CarveOutDateString(hl7DateString);
             if (s.Length == 0) {
                 return;
             }
-            ConvertToDate(s);
+            ConvertToDate(hl7DateString);
         }
 
         /// <summary>
@@ -332,11 +332,11 @@ namespace UltraPortMySQLOdbcObjects {
 
                 int i = oVB.InStr(s, "+", false);
                 if (i > 0) {
-                    s = oVB.Mid(s, i - 1);
+                    s = oVB.Mid(s, 1, i - 1);
                 }
                 i = oVB.InStr(s, "-", false);
                 if (i > 0) {
-                    s = oVB.Mid(s, i - 1);
+                    s = oVB.Mid(s, 1, i - 1);
                 }
 
                 if (s.Length > 14) {
