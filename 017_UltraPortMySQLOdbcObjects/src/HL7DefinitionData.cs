@@ -877,9 +877,8 @@ namespace UltraPortMySQLOdbcObjects
             }
         }
         /// <summary>
-        /// The finalizer empties the component lists of the data types its fields point to. Those
-        /// objects are shared with the parent's AllDataTypes, so this can empty types other objects
-        /// still use.
+        /// The finalizer empties only this segment's own field list. The data types its fields
+        /// point to are shared with the parent's AllDataTypes and are left untouched.
         /// </summary>
         ~HL7DataSegmentDef()
         {
@@ -892,10 +891,7 @@ namespace UltraPortMySQLOdbcObjects
         #region InternalMethods
         internal void Clear()
         {
-            for (int k = 1; k <= Fields.Count; k++)
-            {
-                Field(k).Clear();
-            }
+            Fields.Clear();
         }
         #endregion
     }
@@ -987,7 +983,7 @@ namespace UltraPortMySQLOdbcObjects
         {
             if (HL7DataType != null)
             {
-                HL7DataType.Clear();
+                HL7DataType = null;
             }
         }
         #endregion
