@@ -71,6 +71,7 @@ namespace UltraPortMySQLOdbcObjects
             WarningsLogged = U.WarningsLogged;
             MessageSize = U.RawHL7Message.Length;
             #endregion
+            BuildLists(U);
         }
 
         private void MakeFullReport()
