@@ -150,7 +150,7 @@ namespace UltraPortMySQLOdbcObjects
             {
                 if (!Exists) return "";
                 if (! HasTruncationIssues()) return "";
-                if (ColumnSize >= Value.Length) return "";
+                if (ColumnSize >= Value.Length && ColumnSize >= OffendingValue.Length) return "";
                 int iSugg = (int) SuggestedSize;
                 if (SuggestedSize < ColumnSize) return "";
                 StringBuilder sb = new StringBuilder("");
