@@ -269,9 +269,9 @@ namespace UltraPortMySQLOdbcObjects
                 // of sibling elements fails to parse.
                 iTMPDoc.LoadXml(strXMLValue);
                 // ImportNode copies the node into this document, because a node owned by another
-                // XmlDocument cannot be appended here. FirstChild is the XML declaration when the
-                // fragment has one, and that declaration is what gets imported.
-                iTmpNode = _Document.ImportNode(iTMPDoc.FirstChild, true);
+                // XmlDocument cannot be appended here. The root element is imported, so any XML
+                // declaration, comment or processing instruction before it is skipped.
+                iTmpNode = _Document.ImportNode(iTMPDoc.DocumentElement, true);
                 iTMPDoc = null;
 
                 return iXMLParent.AppendChild(iTmpNode);
