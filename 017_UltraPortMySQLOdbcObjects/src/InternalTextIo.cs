@@ -368,9 +368,15 @@ namespace UltraPortMySQLOdbcObjects
 
                 byte[] myBuffer = new byte[lTmpBytesRemaining];
 
-                // The return value of Read is ignored, so if fewer bytes arrive, the end of the
-                // buffer stays zero.
-                MyFs.Read(myBuffer, 0, (int)lTmpBytesRemaining);
+                // Read is called until the block is full or the stream ends, and the buffer is
+                // trimmed to the bytes actually read.
+                int iRead = 0;
+                int iCount;
+                while (iRead < lTmpBytesRemaining && (iCount = MyFs.Read(myBuffer, iRead, (int)lTmpBytesRemaining - iRead)) > 0)
+                {
+                    iRead += iCount;
+                }
+                if (iRead < myBuffer.Length) { Array.Resize(ref myBuffer, iRead); }
 
                 return myBuffer;
             }
@@ -410,12 +416,17 @@ namespace UltraPortMySQLOdbcObjects
 
                 byte[] myBuffer = new byte[lTmpBytesRemaining];
 
-                MyFs.Read(myBuffer, 0, (int)lTmpBytesRemaining);
+                int iRead = 0;
+                int iCount;
+                while (iRead < lTmpBytesRemaining && (iCount = MyFs.Read(myBuffer, iRead, (int)lTmpBytesRemaining - iRead)) > 0)
+                {
+                    iRead += iCount;
+                }
 
                 // The bytes are decoded with myEncoding, which defaults to Encoding.Default, the
                 // system ANSI code page. The encoding overloads replace it for this call and every
                 // later one.
-                string sValue = myEncoding.GetString(myBuffer);
+                string sValue = myEncoding.GetString(myBuffer, 0, iRead);
 
                 return sValue;
             }
