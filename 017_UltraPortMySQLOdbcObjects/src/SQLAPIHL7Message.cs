@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Text;
 
 namespace UltraPortMySQLOdbcObjects {
@@ -342,8 +343,9 @@ namespace UltraPortMySQLOdbcObjects {
                 // A non-alphanumeric name is rejected with error 43310 and the segment is cleared
                 // again, so no fields from that text survive.
                 if (!oVB.IsAlphaNumeric(SegmentName)) {
-                    LastException.SetException($"Segment Names must be alpha numeric - Invalid [{SegmentName}]", "~Value", 43310);
+                    string badName = SegmentName;
                     Clear();
+                    LastException.SetException($"Segment Names must be alpha numeric - Invalid [{badName}]", "~Value", 43310);
                     return;
                 }
 
@@ -612,14 +614,14 @@ namespace UltraPortMySQLOdbcObjects {
                 return "";
             }
             int index = componentNumber - 1;
-            return iA[index].GetSubComponentValue(subComponentNumber - 1);
+            return iA[index].GetSubComponentValue(subComponentNumber);
         }
         internal string GetLongestComponentValue(int componentNumber) {
             string sReturnValue = "";
             if (Instances <= 0) {
                 return "";
             }
-            if (Components.Count < componentNumber) {
+            if (Components.Max(c => c.Count) < componentNumber) {
                 return "";
             }
             if (componentNumber <= 0) {
