@@ -416,18 +416,11 @@ namespace UltraPortMySQLOdbcObjects
             // in the same transaction.
             ImportMessageSQL.Add(oTransaction.GenerateSQL());
 
-            // The deletes run in their own transaction, before the import. If the import then
-            // fails, the old rows are already gone and the header row is left with Loaded = 0 and
-            // HL7Message null.
+            // The deletes run first, in the same transaction as the import, so a failed import
+            // leaves the old rows and the header row as they were.
             if (DeleteTransaction.Count > 0)
             {
-                if (!conn.RunTransaction(DeleteTransaction, -1))
-                {
-                    OperationEnded = DateTime.Now;
-                    LastException.SetException("Reload Failed: " + conn.LastException.ExceptionMessage, "ImportHL7Message()", conn.LastException.ExceptionNumber);
-                    return new HL7ImportResults(this, false);
-
-                }
+                ImportMessageSQL.InsertRange(0, DeleteTransaction);
             }
             if (!conn.RunTransaction(this.ImportMessageSQL,-1))
             {
