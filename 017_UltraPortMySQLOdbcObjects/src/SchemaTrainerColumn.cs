@@ -128,9 +128,8 @@ namespace UltraPortMySQLOdbcObjects
                     return ""; // now tricks with columns we dont need to fix
                 }
 
-                // Returns nothing when Value already fits, even if SuggestedSize was raised
-                // earlier.
-                if (ColumnSize >= Value.Length)
+                // Returns nothing when SuggestedSize already fits the column.
+                if (ColumnSize >= SuggestedSize)
                 {
                     return ""; // now tricks with columns we dont need to fix, they are already fixed
                 }
@@ -166,6 +165,7 @@ namespace UltraPortMySQLOdbcObjects
                 {
                     sValue = oVB.TruncateTo(OffendingValue, 50) + "...[+" + (OffendingValue.Length - 50).ToString() + " more characters]";
                 }
+                sValue = sValue.Replace("*/", "* /");
 
 
                 oSB.Append("-In Table [" + TableName + "] Column [" + ColumnName + "] a truncation issue was detected." + vbCrLf);
