@@ -524,11 +524,11 @@ namespace UltraPortMySQLOdbcObjects
 
             }
             // Segments that already have an A table get only the B table and its index. The name
-            // comes from the list key as stored, not upper-cased here.
-            for (i = 0; i < U.MissingSegmentBTables.Count; i++)
+            // comes from the upper-cased list key.
+            for (i = 0; i < tmpSegmentsListB.Count; i++)
             {
                 sb.Clear();
-                string aSegment = U.MissingSegmentBTables.Keys[i];
+                string aSegment = tmpSegmentsListB.Keys[i];
                 string vResponse;
                 TableName = U.SchemaPrefix + "_Segment_" + aSegment + "_B";
                 vResponse = "CREATE TABLE " + TableName + " (" + oVB.VBCrLf;
