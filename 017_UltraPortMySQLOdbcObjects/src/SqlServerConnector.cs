@@ -609,12 +609,13 @@ namespace UltraPortMySQLOdbcObjects
                 {
                     tableFill = new DataTable(queryItems[i].TableName);
                     smartSchemaSet.Tables.Add(tableFill);
-                    if (fillSchema)
-                    {
-                        // Each FillSchema call runs the whole batch, so with fillSchema set the
-                        // batch is executed once per item plus once for the data.
-                        oAdapt.FillSchema(tableFill, SchemaType.Source);
-                    }
+                    oAdapt.TableMappings.Add(i == 0 ? "Table" : "Table" + i.ToString(), tableFill.TableName);
+                }
+                if (fillSchema)
+                {
+                    // FillSchema runs the whole batch, so with fillSchema set the
+                    // batch is executed once for the schema plus once for the data.
+                    oAdapt.FillSchema(smartSchemaSet, SchemaType.Mapped);
                 }
                 oAdapt.Fill(smartSchemaSet);
 
@@ -654,7 +655,7 @@ namespace UltraPortMySQLOdbcObjects
                     DataTable tableFill = new DataTable(strTblName);
                     oSmartSchema.Tables.Add(tableFill);
                     oAdapt.FillSchema(tableFill, SchemaType.Source);
-                    oAdapt.Fill(oSmartSchema);
+                    oAdapt.Fill(oSmartSchema, strTblName);
                 }
 
                 return oSmartSchema;
