@@ -166,13 +166,15 @@ namespace UltraPortMySQLOdbcObjects
             // Building the copy goes through the constructor, so it opens a connection and reloads
             // the schema before the lists below are filled in.
             var oNew = new UPSInfo(MyKey);
+            oNew.AllSchemaTables.Clear();
+            oNew.SegmentTables.Clear();
             oNew.LastException.SetException(LastException);
             oNew.SchemaIsLoaded = SchemaIsLoaded;
             oNew.SchemaPrefix = SchemaPrefix;
 
-            // Tables are read by index from AllSchemaTables while the count comes from
-            // SegmentTables.
-            for (int I = 0; I < SegmentTables.Count; I++)
+            // Tables are read by index from AllSchemaTables, and the count comes from the same
+            // list.
+            for (int I = 0; I < AllSchemaTables.Count; I++)
             {//---------------------
                 UPSTable oTable = AllSchemaTables.Values[I];
                 UPSTable oTableNew = oTable.Copy();
@@ -667,10 +669,9 @@ namespace UltraPortMySQLOdbcObjects
         /// <returns></returns>
         public UPSHL7SegmentTables GetUPSHL7SegmentTables(string segmentName)
         {//--------------------------------------------------
-            // These keys use the prefix without upper casing, but SegmentTables keys are upper
-            // case, so a lower case prefix finds no tables.
-            string sKeyA = MyKey.SchemaPrefix + "_SEGMENT_" + segmentName.ToUpper() + "_A";
-            string sKeyB = MyKey.SchemaPrefix + "_SEGMENT_" + segmentName.ToUpper() + "_B";
+            // These keys use the upper case prefix, since SegmentTables keys are upper case.
+            string sKeyA = MyKey.SchemaPrefix.ToUpper() + "_SEGMENT_" + segmentName.ToUpper() + "_A";
+            string sKeyB = MyKey.SchemaPrefix.ToUpper() + "_SEGMENT_" + segmentName.ToUpper() + "_B";
 
 
             int iPos = SegmentTables.IndexOfKey(sKeyA);
