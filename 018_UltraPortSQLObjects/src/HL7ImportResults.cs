@@ -162,7 +162,7 @@ internal class HL7ImporterColumn : UPSColumn {
                 return "";
             }
 
-            if (ColumnSize >= Value.Length) {
+            if (ColumnSize >= OffendingValue.Length) {
                 return "";
             }
             
