@@ -208,9 +208,9 @@ namespace UltraPortSQLObjects
                 {
                     fTemp = 1;
                 }
-                // float.ToString follows the current culture, so 0.5 may be written as "0,5" where
-                // the comma is the decimal mark.
-                strReturn = strReturn + "," + fTemp.ToString() + ")";
+                // The invariant culture keeps the decimal mark a period, so 0.5 is written as "0.5"
+                // whatever the current culture.
+                strReturn = strReturn + "," + fTemp.ToString(System.Globalization.CultureInfo.InvariantCulture) + ")";
             }
             else
             {
