@@ -62,8 +62,12 @@ namespace UltraPortSQLObjects
                 using (MemoryStream stream = new MemoryStream(Convert.FromBase64String(base64)))
                 {
                     // Image.FromStream expects its stream to stay open for the life of the image,
-                    // and here the stream is closed and disposed before the image is returned.
-                    Image MyReturn = Image.FromStream(stream);
+                    // so the decoded image is copied into a Bitmap that does not depend on the stream.
+                    Image MyReturn;
+                    using (Image decoded = Image.FromStream(stream))
+                    {
+                        MyReturn = new Bitmap(decoded);
+                    }
                     stream.Close();
                     return MyReturn;
                 }
