@@ -80,10 +80,10 @@ namespace UltraPortSQLObjects
                 }
                 if((UseDynamicCommandTimeOut)&&(CommandTimeout < 5)) strBld.Append(Environment.NewLine + "Command Timeout must be a minimum of 5 seconds.");
 
-                // The messages are only collected. Validate reports pass or fail and does not
-                // store the text in LastException.
+                // The messages are collected and, on failure, stored in LastException.
                 if(strBld.ToString().Length > 0)
                 {
+                    LastException.SetException(strBld.ToString().Trim(), "Validate()", 32001);
                     return false;
                 }
                 return true;
@@ -102,7 +102,7 @@ namespace UltraPortSQLObjects
                 {
                     ClearErrors();
                     // Validate also clears errors, and an invalid setup gives an empty string with
-                    // no error recorded.
+                    // the reason recorded.
                     if (!Validate()) return "";
 
                     string strConnectionStr;
@@ -587,8 +587,9 @@ namespace UltraPortSQLObjects
                     // the list order.
                     DataTable dtAdd = new DataTable(queryItems[i].TableName);
                     dsTables.Tables.Add(dtAdd);
-                    if (fillSchema) adapter.FillSchema(dtAdd, SchemaType.Source);
+                    adapter.TableMappings.Add(i == 0 ? "Table" : "Table" + i.ToString(), dtAdd.TableName);
                 }
+                if (fillSchema) adapter.FillSchema(dsTables, SchemaType.Mapped);
                 adapter.Fill(dsTables);
 
                 return dsTables;
@@ -620,7 +621,7 @@ namespace UltraPortSQLObjects
                     DataTable dtAdd = new DataTable(strTableName);
                     dsTables.Tables.Add(dtAdd);
                     adapter.FillSchema(dtAdd, SchemaType.Source);
-                    adapter.Fill(dsTables);
+                    adapter.Fill(dsTables, strTableName);
                 }
                 return dsTables;
             }
