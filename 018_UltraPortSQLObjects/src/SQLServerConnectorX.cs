@@ -345,14 +345,15 @@ namespace UltraPortSQLObjects
                     if (CommandTimeout < 5) sb.Append(Environment.NewLine + "Command Timeout must be a minimum of 5 seconds.");
                 }
 
-                // Any appended message means failure, but the message text is not stored in
-                // LastException, so LastError stays empty here.
+                // Any appended message means failure, and the message text is stored in
+                // LastException, so LastError reports it.
                 if (sb.ToString().Length == 0)
                 {
                     return true;
                 }
 
                 string sss = "SQL Connector Error(s):" + sb.ToString();
+                LastException.SetException(sss, "Validate()", 32001);
                 return false;
             }
             catch (Exception ex)
@@ -923,11 +924,14 @@ namespace UltraPortSQLObjects
                     var dt = new DataTable(queryItems[x].TableName);
                     ds.Tables.Add(dt);
 
-                    // FillSchema runs the whole batch once per item to read its schema.
-                    if (fillSchema) sda.FillSchema(dt, SchemaType.Source);
+                    // Each result set is mapped by position onto its named table.
+                    sda.TableMappings.Add(x == 0 ? "Table" : "Table" + x.ToString(), queryItems[x].TableName);
                 }
 
-                // Fill uses the existing tables in order. Extra result sets get default-named
+                // FillSchema runs the batch once and applies each result set's schema to its own table.
+                if (fillSchema) sda.FillSchema(ds, SchemaType.Mapped);
+
+                // Fill uses the mapped tables in order. Extra result sets get default-named
                 // tables.
                 sda.Fill(ds);
 
@@ -971,9 +975,8 @@ namespace UltraPortSQLObjects
                     ds.Tables.Add(dt);
 
                     sda.FillSchema(dt, SchemaType.Source);
-                    // Fill(ds) with no name fills "Table", not the table created above, so the
-                    // data lands in "Table" while the preset table keeps only the schema.
-                    sda.Fill(ds);
+                    // Fill by name so the data lands in the table created above.
+                    sda.Fill(ds, s);
                 }
 
                 return ds;
