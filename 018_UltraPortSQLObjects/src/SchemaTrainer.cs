@@ -270,6 +270,11 @@ namespace UltraPortSQLObjects
                                             mCol.SQLDataType = "Varchar";
                                             mCol.IsC0Column = false;
                                             mCol.Value = sVal;
+                                            if (sVal.Length > mCol.ColumnSize)
+                                            {
+                                                mCol.OffendingValue = sVal;
+                                                mCol.SuggestedSize = sVal.Length + UsefulStrings.TruncatedColumnPaddingSize;
+                                            }
                                             MessageDataColumns.Add(mCol.Key, mCol);
                                         }
                                     }
@@ -481,9 +486,8 @@ namespace UltraPortSQLObjects
                 {
                     return "";
                 }
-                // No statement is produced when the current value fits, even if an earlier value
-                // did not.
-                if (ColumnSize >= Value.Length)
+                // No statement is produced when the suggested size fits in the column.
+                if (ColumnSize >= SuggestedSize)
                 {
                     return "";
                 }
