@@ -435,13 +435,13 @@ namespace UltraPortSQLObjects
                 AddSegmentSuggestions.Add(sCMD);
             }
 
-            // This loop reads U.MissingSegmentBTables directly and ignores
-            // IgnoreMissingSegmentTables. It also uses the key as the segment name, where the
-            // report text above uses the value.
-            for (t = 0; t < U.MissingSegmentBTables.Count; t++)
+            // This loop reads MissingBtables, which stays empty when IgnoreMissingSegmentTables is
+            // set. It uses the upper-cased key as the segment name, where the report text above
+            // uses the value.
+            for (t = 0; t < MissingBtables.Count; t++)
             {
                 StringBuilder newCT = new StringBuilder("");
-                string sSegment = U.MissingSegmentBTables.Keys[t];
+                string sSegment = MissingBtables.Keys[t];
                 string sCMD;
                 string sTable = U.SchemaPrefix + "_Segment_" + sSegment + "_B";
                 sCMD = "CREATE TABLE " + sTable + " (" + oVB.VBCrLf;
