@@ -175,7 +175,9 @@ namespace UltraPortSQLObjects
             cp.LastException.SetException(this.LastException);
             cp.SchemaIsLoaded = this.SchemaIsLoaded;
             cp.SchemaPrefix = this.SchemaPrefix;
-            for (var i = 0; i < SegmentTables.Count; i++)
+            cp.AllSchemaTables.Clear();
+            cp.SegmentTables.Clear();
+            for (var i = 0; i < AllSchemaTables.Count; i++)
             {
                 var source = AllSchemaTables.Values[i];
                 var newtable = source.Copy();
