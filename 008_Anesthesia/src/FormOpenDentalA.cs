@@ -780,8 +780,8 @@ namespace Anesthesia {
         return;
       }
       try {
-        string comm3 = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "'";
- 			  DataCore.GetScalar(comm3);
+        string comm3 = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "' AND InitialType = @p0";
+ 			  DataCore.GetScalar(comm3, (int)ToothInitialType.Missing);
       }
       catch {
 
@@ -878,7 +878,7 @@ namespace Anesthesia {
 
         if (procCur.ToothNum == string.Empty) { 
           Procedures.Update(procCur, procOld, false, false, false);
-          textNotes.Text = procOldThis.Note;
+          textNotes.Text = procCur.Note;
           return;
         }
       }
