@@ -950,8 +950,8 @@ namespace Anesthesia
         
 		public static void RevertMissingToothGraphic(System.Object sender, OpenDentBusiness.Procedure procCur) {
             try {
-                string command = "DELETE FROM toothinitial WHERE PatNum = '" + DataConnectionBase.SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + DataConnectionBase.SOut.String(procCur.ToothNum) + "'";
-                OpenDentBusiness.DataCore.GetScalar(command);
+                string command = "DELETE FROM toothinitial WHERE PatNum = '" + DataConnectionBase.SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + DataConnectionBase.SOut.String(procCur.ToothNum) + "' AND InitialType = @p0";
+                OpenDentBusiness.DataCore.GetScalar(command, (int)OpenDentBusiness.ToothInitialType.Missing);
             }
             catch { 
             }
