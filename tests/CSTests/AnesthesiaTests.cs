@@ -85,6 +85,7 @@ namespace CSTests {
 			Assert.Equal("0", Scalar("SELECT COUNT(*) FROM anesthvsmdata"));//the last steps' tables exist
 			Assert.Equal("0", Scalar("SELECT COUNT(*) FROM anesthmedsupplier"));
 			new Plugin().Host = Form;
+			Assert.Equal("longtext,longtext", Scalar("SELECT GROUP_CONCAT(DATA_TYPE) FROM information_schema.COLUMNS WHERE TABLE_SCHEMA=DATABASE() AND COLUMN_NAME='HL7Message'"));
 			Assert.Equal("1", Scalar("SELECT COUNT(*) FROM preference"));
 			Assert.Equal("1", Scalar("SELECT COUNT(*) FROM anesthlocation"));
 		}
@@ -242,6 +243,10 @@ namespace CSTests {
 			ODtextBox textNotes = new ODtextBox();
 			plugin.HookAddCode(new FormProcEdit(lower), "FormProcEdit.butSetComplete_Click_end", lower, lower.Copy(), textNotes);
 			Assert.Equal("Lower: N2O 40%", textNotes.Text);
+			Procedure noTooth = Procedures.GetOneProc(1, true);
+			noTooth.Note = noTooth.ToothNum = "";
+			plugin.HookAddCode(new FormProcEdit(noTooth), "FormProcEdit.butSetComplete_Click_end", noTooth, noTooth.Copy(), textNotes);
+			Assert.Equal("Upper: N2O 30%\n+-+\nLower: N2O 40%", textNotes.Text);
 			Procedure inAppt = Procedures.GetOneProc(1, true);
 			inAppt.Note = "";
 			inAppt.ToothNum = "AS";
@@ -262,6 +267,14 @@ namespace CSTests {
 			formP.Show();
 			Button butLocal = (Button)formP.Controls.Find("butLocal", false).Single();
 			AnswerDialogs(f => { ((FormAddNotes)f).localNote = "Lidocaine 2%"; f.DialogResult = DialogResult.OK; }, butLocal.PerformClick);
+			formP.Close();
+			Assert.Equal("Local Anesthesia: Lidocaine 2%\r\n\r\nUpper: N2O 30%\n+-+\nLower: N2O 40%", formP.textNotes.Text);
+			Prefs("SplitNotes");
+			proc.ToothNum = "";//no tooth: the whole default note
+			formP = new FormProcEdit(proc);
+			plugin.HookAddCode(formP, "FormProcEdit.FillControlsOnStartup_end", proc, proc.Copy());
+			formP.Show();
+			AnswerDialogs(f => { ((FormAddNotes)f).localNote = "Lidocaine 2%"; f.DialogResult = DialogResult.OK; }, ((Button)formP.Controls.Find("butLocal", false).Single()).PerformClick);
 			formP.Close();
 			Assert.Equal("Local Anesthesia: Lidocaine 2%\r\n\r\nUpper: N2O 30%\n+-+\nLower: N2O 40%", formP.textNotes.Text);
 		}
@@ -291,6 +304,13 @@ namespace CSTests {
 			Assert.Equal(((int)ProcStat.Cn).ToString(), Scalar("SELECT ProcStatus FROM procedurelog WHERE ProcNum=3"));
 			plugin.HookAddCode(new FormProcEdit(null ?? new Procedure()), "FormProcEdit.butDelete_Click_end", Procedures.GetOneProc(3, true));
 			Assert.Equal("0", Scalar("SELECT COUNT(*) FROM toothinitial"));
+			ToothInitials.SetValue(1, "30", ToothInitialType.Hidden);
+			ToothInitials.SetValue(1, "", ToothInitialType.Hidden);//a mark without a tooth, such as a drawing
+			Item("Treatment Planned").PerformClick();//only a missing mark goes
+			DataCore.NonQ("UPDATE procedurelog SET ToothNum='' WHERE ProcNum=3");
+			Item("Treatment Planned").PerformClick();
+			plugin.HookAddCode(new FormProcEdit(new Procedure()), "FormProcEdit.butDelete_Click_end", Procedures.GetOneProc(3, true));
+			Assert.Equal("2", Scalar("SELECT COUNT(*) FROM toothinitial"));
 		}
 
 		[Fact]
