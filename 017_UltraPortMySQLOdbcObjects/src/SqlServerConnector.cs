@@ -76,8 +76,7 @@ namespace UltraPortMySQLOdbcObjects
 
         /// <summary>
         /// Each missing setting appends its own line; the method succeeds only when nothing was
-        /// appended. The collected message is not stored in LastException, so a false result here
-        /// leaves IsError false.
+        /// appended. On failure the collected message is stored in LastException.
         /// </summary>
         public bool Validate()
         {
@@ -112,6 +111,7 @@ namespace UltraPortMySQLOdbcObjects
                 else
                 {
                     String ErrMsg = "SQL Connector Error(s):" + builder.ToString();
+                    LastException.SetException(ErrMsg, "Validate()", 32001);
                     return false;
                 }
 
@@ -431,7 +431,7 @@ namespace UltraPortMySQLOdbcObjects
                         catch (Exception exq)
                         {
                             RecordsAffectedByLastSQL = 0;
-                            oTran.Rollback();
+                            try { oTran.Rollback(); } catch { }
                             CloseConnection();
                             LastException.SetException(exq.Message, "RunTransaction()", 411033); //command execution failed
                             return false;
@@ -448,7 +448,7 @@ namespace UltraPortMySQLOdbcObjects
                 // before that.
                 if (booOkToBegin)
                 {
-                    oTran.Rollback();
+                    try { oTran.Rollback(); } catch { }
                 }
                 LastException.SetException(ex.Message, "RunTransaction()", 115488); //TRANSACTION FAILED
                 return false;
