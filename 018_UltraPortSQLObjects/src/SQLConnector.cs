@@ -459,7 +459,7 @@ namespace UltraPortSQLObjects
                     catch (Exception ex)
                     {
                         RecordsAffectedByLastSQL = 0;
-                        sqlTran.Rollback();
+                        try { sqlTran.Rollback(); } catch { }
                         CloseConnection();
                         LastException.SetException(ex.Message, "RunTransaction()", 411033);
                         return false;
@@ -473,7 +473,7 @@ namespace UltraPortSQLObjects
             {
                 LastException.SetException(ex.Message, "RunTransaction()", 115488);
                 RecordsAffectedByLastSQL = 0;
-                if (isOpen) sqlTran.Rollback();
+                if (isOpen) try { sqlTran.Rollback(); } catch { }
                 return false;
             }
         }
