@@ -134,6 +134,8 @@ namespace CSTests
             var c1 = SqlServerKey().NewSchemaConnector();
             Assert.False(c1.VerifyConnection());
             Assert.NotEqual("", c1.LastError);
+            Assert.False(Set(c1, ("SQLPassword", "")).VerifyConnection());
+            Assert.Contains("Password is missing", c1.LastError);
             var ms2 = Set(BehindTheCheck(new MS2.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
             var c2 = ms2.NewSchemaConnector();
             Assert.False(c2.VerifyConnection());
@@ -237,7 +239,16 @@ namespace CSTests
             Assert.True(conn.RunTransaction(new List<string> { "CREATE TABLE t16_probe (id INT, name VARCHAR(20))", "INSERT INTO t16_probe VALUES (1, 'one')" }), conn.LastError);
             Assert.Equal("one", conn.OpenSQLDataTable("SELECT name FROM t16_probe", "probe").Rows[0]["name"]);
             Assert.Single(conn.OpenSQLQuery("SELECT * FROM t16_probe", "probe").Tables["probe"].Rows);
+            Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t16_probe", "probe", true).Rows);
+            var two = conn.OpenSQLQueries(new List<My1.HSQLQueryItem> { new My1.HSQLQueryItem("SELECT id FROM t16_probe;", "ids"), new My1.HSQLQueryItem("SELECT name FROM t16_probe;", "names") }, true);
+            Assert.Equal(new[] { "ids", "names" }, two.Tables.Cast<DataTable>().Select(t => t.TableName));
+            Assert.Equal(("one", 20), ((string)two.Tables["names"].Rows[0]["name"], two.Tables["names"].Columns["name"].MaxLength));
+            Assert.False(conn.RunTransaction(new List<string> { "INSERT INTO t16_probe VALUES (2, 'two')", "KILL CONNECTION_ID()" }));
+            Assert.NotEqual("", conn.LastError);
+            Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t16_probe", "probe").Rows);
             conn.CloseConnection();
+            Assert.False(Set(conn, ("SQLPassword", "")).VerifyConnection());
+            Assert.Contains("Password is missing", conn.LastError);
         }
 
         [Fact]
@@ -249,7 +260,16 @@ namespace CSTests
             Assert.True(conn.RunTransaction(new List<string> { "CREATE TABLE t17_probe (id INT, name VARCHAR(20))", "INSERT INTO t17_probe VALUES (1, 'one')" }), conn.LastError);
             Assert.Equal("one", conn.OpenSQLDataTable("SELECT name FROM t17_probe", "probe").Rows[0]["name"]);
             Assert.Single(conn.OpenSQLQuery("SELECT * FROM t17_probe", "probe").Tables["probe"].Rows);
+            Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t17_probe", "probe", true).Rows);
+            var one = conn.OpenSQLQueries(new List<My2.HSQLQueryItem> { new My2.HSQLQueryItem("SELECT name FROM t17_probe", "names") }, true);
+            Assert.Equal(new[] { "names" }, one.Tables.Cast<DataTable>().Select(t => t.TableName));
+            Assert.Equal("one", one.Tables["names"].Rows[0]["name"]);
+            Assert.False(conn.RunTransaction(new List<string> { "INSERT INTO t17_probe VALUES (2, 'two')", "KILL CONNECTION_ID()" }));
+            Assert.NotEqual("", conn.LastError);
+            Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t17_probe", "probe").Rows);
             conn.CloseConnection();
+            Assert.False(Set(conn, ("ODBCPassword", "")).VerifyConnection());
+            Assert.Contains("Password is missing", conn.LastError);
         }
     
         [Fact]
