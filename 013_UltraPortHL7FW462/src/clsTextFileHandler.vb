@@ -68,8 +68,13 @@ Friend Class clsTextFileHandler
             Dim temp As Byte() = New Byte(oMet.ItemSize - 1) {}
             '
             'Read the next length bytes into the array
-            MyFs.Read(temp, 0, oMet.ItemSize)
-            Return System.Text.Encoding.Default.GetString(temp)
+            Dim intRead As Integer = 0
+            Dim intCount As Integer = 1
+            Do While intRead < temp.Length AndAlso intCount > 0
+                intCount = MyFs.Read(temp, intRead, temp.Length - intRead)
+                intRead += intCount
+            Loop
+            Return System.Text.Encoding.Default.GetString(temp, 0, intRead)
         Catch ex As Exception
             SetException(ex.Message, "GetMsgString()", 443311)
             enError = HL7FileAnalyzer.EHFA_ErrorType.EHFA_SystemError
@@ -319,10 +324,16 @@ Friend Class clsTextFileHandler
             Dim Temp As Byte() = New Byte(lngNextBuffSize) {}
             '
             'Read the next length bytes into the array
-            MyFs.Read(Temp, 0, lngNextBuffSize)
+            Dim intRead As Integer = 0
+            Dim intCount As Integer = 1
+            Do While intRead < lngNextBuffSize AndAlso intCount > 0
+                intCount = MyFs.Read(Temp, intRead, lngNextBuffSize - intRead)
+                intRead += intCount
+            Loop
             '
-            'Return the bytes as a string value
-            Return System.Text.Encoding.Default.GetString(Temp)
+            'Return the bytes read as a string value, one character per byte (ISO-8859-1), so an
+            'index in it is a byte offset in the file; the marker searched for is ASCII
+            Return System.Text.Encoding.GetEncoding(28591).GetString(Temp, 0, intRead)
             '
         Catch ex As Exception
             SetException(ex.Message, "ReadBlock()", 100765)
