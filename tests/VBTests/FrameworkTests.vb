@@ -176,6 +176,12 @@ Public Class FrameworkTests
         Assert.Equal(HL7FileAnalyzer.EHFA_ErrorType.EHFA_NoError, oAnalyzer.AnalyzeHL7File(strFile))
         Dim lst As List(Of HL7Message) = oAnalyzer.GetMatchingHL7Messages(New HL7MatchingEngine("PID", 5, HL7SearchOperatorENUM.HL7Search_BeginsWith, "DOE"))
         Assert.Equal({"MSG00001", "MSG00003"}, lst.Select(Function(x) x.MSH_MessageControlID).ToArray)
+        ' Characters of more than one byte in the file's encoding, or bytes the system's does not read.
+        For Each enc As Text.Encoding In {New Text.UTF8Encoding(False), Text.Encoding.GetEncoding(28591)}
+            File.WriteAllText(strFile & enc.WebName, SampleMessage.Replace("DOE^JOHN", "MÜLLER^JOSÉ") & SampleMessage.Replace("MSG00001", "MSG00002"), enc)
+            Assert.Equal(HL7FileAnalyzer.EHFA_ErrorType.EHFA_NoError, oAnalyzer.AnalyzeHL7File(strFile & enc.WebName))
+            Assert.StartsWith("MSH|", oAnalyzer.GetHL7MessageString(2))
+        Next
     End Sub
 
     <Fact>
