@@ -201,6 +201,14 @@ namespace CSTests
             Assert.True(fileAnalyzer.AnalyzeFile(file), fileAnalyzer.LastError);
             Assert.Equal(2, fileAnalyzer.MessageCount);
             Assert.Equal("MSG00002", fileAnalyzer.GetHL7Message(2).MessageControlID);
+            // Characters of more than one byte in the file's encoding, or bytes the system's does not read.
+            foreach (var encoding in new[] { new System.Text.UTF8Encoding(false), System.Text.Encoding.GetEncoding(28591) })
+            {
+                File.WriteAllText(file + encoding.WebName, two.Replace("DOE^JOHN", "MÜLLER^JOSÉ"), encoding);
+                Assert.True(fileAnalyzer.AnalyzeFile(file + encoding.WebName), fileAnalyzer.LastError);
+                Assert.StartsWith("MSH|", fileAnalyzer.GetRawHL7(2));
+                Assert.Equal("MSG00002", fileAnalyzer.GetHL7Message(2).MessageControlID);
+            }
         }
 
         [Fact]
