@@ -213,7 +213,7 @@ namespace SchemaEngineAPI
                 XmlDocument Doc = new XmlDocument();
                 Doc.LoadXml(strXMLValue);
 
-                Child = _Document.ImportNode(Doc.FirstChild, true);
+                Child = _Document.ImportNode(Doc.DocumentElement, true);
                 Doc = null;
                 return iXMLParent.AppendChild(Child);
             }
