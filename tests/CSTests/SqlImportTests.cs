@@ -231,6 +231,9 @@ namespace CSTests
             Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), date.DateValue);
             Assert.StartsWith("20240105083000", date.HL7Value());
             Assert.False(new My2.HL7DateConverter().ConvertHL7DateString("2024-13-45"));
+            Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), new My2.HL7DateConverter("20240105083000+0100").DateValue);
+            var pid = MySqlKey("T16").NewHL7Message(Adt.Replace("12345^^^MRN", "12345&A&B^^^MRN")).GetSegment(2);
+            Assert.Equal(("12345", "A"), (pid.Field(3).GetComponentValue(1), pid.Field(3).GetComponentValue(1, 1, 2)));
             var encoder = new My2.HL7MessageEncoder();
             Assert.True(encoder.IsANSI());
             Assert.True(encoder.SetEncodingCharacters("^~\\&"));
