@@ -181,6 +181,13 @@ namespace CSTests
             Assert.Contains("PID", segments);
             Assert.Contains("XPN", reports.CreateAllDataTypesReport());
             Assert.Contains("<html>", reports.CreateSegmentReport("MSH"));
+            // A reload leaves the old segments to the finalizer; a field held from them keeps its type.
+            var definition = key.NewDefinitionDataClass(VendorXml());
+            var name = definition.GetSegment("PID").Field(5);
+            Assert.True(definition.OpenVendor(VendorXml()), definition.LastError);
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
+            Assert.Equal(3, name.ComponentCount);
         }
 
         [Fact]
