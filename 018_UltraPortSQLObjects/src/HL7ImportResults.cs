@@ -307,7 +307,7 @@ public class HL7ImportResults {
         SegmentCount = U.SegmentCount;
         WarningsLogged = U.WarningsLogged;
         MessageSize = U.RawHL7Message.Length;
-
+        BuildLists(U);
     }
     #endregion
     #region MakeFullReport
