@@ -262,6 +262,11 @@ namespace UltraPortMySQLOdbcObjects
                             oCol2.SQLDataType = "Varchar";
                             oCol2.IsC0Column = false;
                             oCol2.Value = sVal;
+                            if (sVal.Length > oCol2.ColumnSize)
+                            {
+                                oCol2.OffendingValue = sVal;
+                                oCol2.SuggestedSize = sVal.Length + UsefulStrings.TruncatedColumnPaddingSize;
+                            }
                             MessageDataColumns.Add(oCol2.Key, oCol2);
                         }
                     }
