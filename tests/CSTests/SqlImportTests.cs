@@ -229,6 +229,8 @@ namespace CSTests
             Assert.False(info.SegmentExistsInSchema("ZZZ"));
             Assert.True(info.GetSchemaTable("T16S_HL7Data").Exists);
             Assert.False(info.GetSchemaTable("T16S_Nothing").Exists);
+            CreateSchema("t16l");
+            Assert.True(MySqlKey("t16l").NewSQLSchemaInfo().GetUPSHL7SegmentTables("PID").Exists);
         }
 
         [Fact]
@@ -310,6 +312,13 @@ namespace CSTests
             var manifest = schema.OpenMessage(msg.MessageID);
             Assert.Equal(2, manifest.SegmentCount);
             Assert.True(manifest.SegmentExists("PID"));
+
+            // A reload whose import fails keeps the message loaded before (the schema script names the ACK table T16I_MessageAcks).
+            Set(key, ("MessageACKSTableName", "T16I_MessageAcks"));
+            Assert.True(key.NewSchemaConnector().ExecuteSQL("CREATE TRIGGER T16I_Refuse BEFORE INSERT ON T16I_Segment_PID_A FOR EACH ROW SIGNAL SQLSTATE '45000'"));
+            Assert.False(key.NewHL7Message(Adt).ImportMessage());
+            Assert.Equal(Adt, schema.FindMessage(msg.PartnerAPP, "MSG00001").HL7Message);
+            Assert.Equal(2, schema.OpenMessage(msg.MessageID).SegmentCount);
         }
     
         [Fact]
@@ -318,6 +327,10 @@ namespace CSTests
             CreateSchema("T16W");
             var key = MySqlKey("T16W");
             Assert.True(key.NewHL7Message(Adt).TrainMessage(true).TrainingWasSuccessful);
+            string twoPids = Adt.Replace("DOE^JOHN", new string('D', 40) + "^JOHN") + "PID|2||12346^^^MRN||ROE^JANE|" + new string('M', 40) + "\r";
+            var suggested = key.NewHL7Message(twoPids).TrainMessage(false);
+            Assert.Contains(suggested.AlterColumnSuggestions, s => s.Contains("MODIFY COLUMN PID_F5_C1 Varchar(45)"));
+            Assert.Contains(suggested.AddColumnSuggestions, s => s.Contains("ADD PID_F6_C1 Varchar(45)"));
             var log = My1.SQL_IMPORTAPIWARNINGLEVEL.SQL_IMPORT_WARNINGLEVEL_INFO;
             Set(key, ("AutoTrain", false), ("AllowAPIToAlterSchema", false), ("DataTruncationWarningLevel", log),
                 ("UnknownSegmentWarningLevel", log), ("UnknownFieldWarningLevel", log), ("UnknownComponentWarningLevel", log));
