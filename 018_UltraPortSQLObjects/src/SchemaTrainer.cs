@@ -518,6 +518,7 @@ namespace UltraPortSQLObjects
                 {
                     dispTruncValue = oVB.TruncateTo(OffendingValue, 50) + "...[+" + (OffendingValue.Length - 50).ToString() + " more characters]";
                 }
+                dispTruncValue = dispTruncValue.Replace("*/", "* /");
 
                 sbComments.Append("-In Table [" + TableName + "] Column [" + ColumnName + "] a truncation issue was detected." + vbCrlf);
                 sbComments.Append("-Value Detected: " + dispTruncValue + vbCrlf);
