@@ -5,7 +5,7 @@ Imports System.Threading
 Imports UltraPortHL7FW462
 Imports Xunit
 
-' The HL7 framework (013 with 014's three newer files), one test per job of issue 2, then the
+' The HL7 framework (013 with 014's three newer files), one test per job, then the
 ' error paths those jobs rest on.
 Public Class FrameworkTests
     Private Const SampleMessage As String = "MSH|^~\&|SENDAPP|SENDFAC|RECAPP|RECFAC|20240131120000||ORU^R01|MSG00001|P|2.3" & vbCr &
@@ -42,7 +42,7 @@ Public Class FrameworkTests
     End Function
 
     <Fact>
-    Public Sub Job01_ParseChangeAndWriteBack()
+    Public Sub ParseChangeAndWriteBack()
         Dim m As HL7Message = Ctl.NewHL7Message
         Assert.True(m.LoadHL7MessageString(SampleMessage))
         Assert.Equal("ORU", m.MSH_MessageType)
@@ -62,7 +62,7 @@ Public Class FrameworkTests
     <InlineData("AA", "")>
     <InlineData("AE", "Unknown patient")>
     <InlineData("AR", "Rejected")>
-    Public Sub Job02_AcknowledgementCarriesCodeTextAndControlID(strCode As String, strText As String)
+    Public Sub AcknowledgementCarriesCodeTextAndControlID(strCode As String, strText As String)
         Dim lm As New ListenerMessage()
         lm.ThisHL7Message = Ctl.BOM & SampleMessage & Ctl.EOM
         Assert.True(lm.PopulateAcknowledgment("", strCode, strText))
@@ -76,7 +76,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job03_ListenerGreetsAndAnswersAClient()
+    Public Sub ListenerGreetsAndAnswersAClient()
         Dim nPort As Integer = FreePort()
         Dim oListener As SimpleIPListener = Ctl.NewSimpleIPListener(nPort, "t1", "echo")
         Dim nConnections As Integer = 0
@@ -102,7 +102,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job04_SenderSendsAndRaisesTheReply()
+    Public Sub SenderSendsAndRaisesTheReply()
         Dim nPort As Integer = FreePort()
         Dim oListener As SimpleIPListener = Ctl.NewSimpleIPListener(nPort, "t1", "echo")
         AddHandler oListener.DataArrival, Sub(id As String, data As String, ByRef reply As String) reply = "GOT:" & data
@@ -127,7 +127,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job05_RouterDeliversAndReadsTheAck()
+    Public Sub RouterDeliversAndReadsTheAck()
         Dim nPort As Integer = FreePort()
         Dim oListener As SimpleIPListener = StartAckListener(nPort)
         Try
@@ -147,7 +147,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job06_XmlSavedAndReadBack()
+    Public Sub XmlSavedAndReadBack()
         Dim strFile As String = Path.Combine(NewFolder(), "settings.xml")
         Dim x As HTXML = Ctl.NewHTXMLDocument
         Assert.True(x.OpenFromString("<PROFILES></PROFILES>"))
@@ -166,7 +166,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job07_SplitCountAndMatchMessagesInAFile()
+    Public Sub SplitCountAndMatchMessagesInAFile()
         Dim strFile As String = Path.Combine(NewFolder(), "batch.hl7")
         File.WriteAllText(strFile, SampleMessage & SampleMessage.Replace("DOE^JOHN", "ROE^RICHARD") & SampleMessage.Replace("MSG00001", "MSG00003"))
         Dim oInfo As New UPFileInformation(strFile)
@@ -185,7 +185,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job08_FieldAsDateAndNumber()
+    Public Sub FieldAsDateAndNumber()
         Dim m As HL7Message = Ctl.NewHL7Message
         m.LoadHL7MessageString(SampleMessage)
         Dim oObx As HL7Segment = m.GetSegment("OBX")
@@ -213,7 +213,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job09_PollFolderAndWatchFile()
+    Public Sub PollFolderAndWatchFile()
         Dim strFolder As String = NewFolder()
         File.WriteAllText(Path.Combine(strFolder, "a.hl7"), SampleMessage)
         File.WriteAllText(Path.Combine(strFolder, "b.txt"), "x")
@@ -236,7 +236,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job10_FileMaintenanceRefusedWithoutLicenceThenPurgesOldFiles()
+    Public Sub FileMaintenanceRefusedWithoutLicenceThenPurgesOldFiles()
         Dim strFolder As String = NewFolder()
         Dim fm As UPFileMaintenance = Ctl.NewFileMaintenanceObject
         Assert.False(fm.AddFolderAndFileExtension(strFolder, "log,xml"))
@@ -263,7 +263,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job11_ServiceControlReportsTheMissingServiceManager()
+    Public Sub ServiceControlReportsTheMissingServiceManager()
         Dim sc As UPServiceController = Ctl.NewServiceController("UPSQLHL7Listener4")
         Assert.Equal("UPSQLHL7Listener4", sc.ServiceName)
         Assert.False(sc.StartService())
@@ -273,7 +273,7 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub Job12_DnsRandomDataAndSequence()
+    Public Sub DnsRandomDataAndSequence()
         Dim dns As New UltraPortDNSLookup
         Assert.True(dns.HostNameExists("localhost"))
         Assert.StartsWith("127.", dns.IPAddressString)
