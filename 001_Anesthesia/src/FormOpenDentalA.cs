@@ -918,8 +918,8 @@ namespace Anesthesia
             keepProcLocked = false;
             if (procCur.ProcStatus == OpenDentBusiness.ProcStat.TP) {
                 try {
-                    string command = "DELETE FROM toothinitial WHERE PatNum = '" + DataConnectionBase.SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + DataConnectionBase.SOut.String(procCur.ToothNum) + "'";
-                    OpenDentBusiness.DataCore.NonQ(command);
+                    string command = "DELETE FROM toothinitial WHERE PatNum = '" + DataConnectionBase.SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + DataConnectionBase.SOut.String(procCur.ToothNum) + "' AND InitialType = @p0";
+                    OpenDentBusiness.DataCore.NonQ(command, (int)OpenDentBusiness.ToothInitialType.Missing);
                 }
                 catch {
                 }

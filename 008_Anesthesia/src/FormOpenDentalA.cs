@@ -742,8 +742,8 @@ namespace Anesthesia {
       
       if(procCur.ProcStatus==OpenDentBusiness.ProcStat.TP) {      
         try {
-          string commandA = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "'";
-          DataCore.NonQ(commandA);
+          string commandA = "DELETE FROM toothinitial WHERE PatNum = '" + SOut.Long(procCur.PatNum) + "' AND ToothNum = '" + SOut.String(procCur.ToothNum) + "' AND InitialType = @p0";
+          DataCore.NonQ(commandA, (int)ToothInitialType.Missing);
         }
         catch {
 
