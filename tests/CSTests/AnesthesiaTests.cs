@@ -225,8 +225,10 @@ namespace CSTests {
 			plugin.HookAddCode(Form.ControlChart, "ContrChart.gridProg_CellDoubleClick_proc2", proc);//not the holder: lock stays
 			Assert.Equal("1", Scalar("SELECT IsLockedProc FROM anesthproclock WHERE ProcNum=1"));
 			Security.CurUser = new Userod { UserNum = 1 };
+			ToothInitials.SetValue(1, proc.ToothNum, ToothInitialType.Hidden);
 			plugin.HookAddCode(new FormProcEdit(proc), "FormProcEdit.butOK_Click_end", proc);
 			Assert.Equal("0", Scalar("SELECT IsLockedProc FROM anesthproclock WHERE ProcNum=1"));
+			Assert.Equal("1", Scalar("SELECT COUNT(*) FROM toothinitial"));//a TP procedure's release removes only a missing mark
 			plugin.HookAddCode(Form.ControlChart, "ContrChart.gridProg_CellDoubleClick_proc", proc, new FormProcEdit(proc));
 			plugin.HookAddCode(Form.ControlChart, "ContrChart.gridProg_CellDoubleClick_proc2", proc);
 			Assert.Equal("0", Scalar("SELECT IsLockedProc FROM anesthproclock WHERE ProcNum=1"));
