@@ -6,7 +6,7 @@ Imports UPSQLListenerMonitor
 Imports Xunit
 
 Public Class MonitorTests
-    ' Job 1: the profiles file is loaded into the tree and each enabled profile's port is polled.
+    ' The profiles file is loaded into the tree and each enabled profile's port is polled.
     <Fact>
     Public Sub TreeShowsOnlineAndOfflineProfiles()
         Dim onL As New TcpListener(IPAddress.Loopback, 0)
@@ -32,7 +32,7 @@ Public Class MonitorTests
             Assert.Equal(ListenerOnlineState.enOnline, oProfiles.GetConnectionState("A"))
             Assert.Equal(ListenerOnlineState.enOffline, oProfiles.GetConnectionState("B"))
             Assert.Equal(1, oProfiles.OffLineProfilesTable.Rows.Count)
-            ' Job 2: a changed file is seen and reloaded.
+            ' A changed file is seen and reloaded.
             Assert.False(oProfiles.ProfilesWereUpdated)
             File.SetLastWriteTime(strFile, Date.Now.AddMinutes(1))
             Assert.True(oProfiles.ProfilesWereUpdated)
@@ -42,7 +42,7 @@ Public Class MonitorTests
         End Try
     End Sub
 
-    ' Job 3: today's traffic log of a profile whose folder is the relative "Logs\", as the listener writes it.
+    ' Today's traffic log of a profile whose folder is the relative "Logs\", as the listener writes it.
     <Fact>
     Public Sub TodaysTrafficLogIsFoundInTheRelativeLogsFolder()
         Dim strProfiles = New UltraPortHL7FW462.UltraPortHL7Controller.HL7Utilities().InstallationFolder & "HL7SQL.Listener.Profiles.xml"
