@@ -304,7 +304,7 @@ namespace CSTests {
 			Assert.Equal("30", Scalar("SELECT ToothNum FROM toothinitial WHERE PatNum=1"));
 			foreach (string text in new[] { "Referred Out", "Condition" }) Item(text).PerformClick();
 			Assert.Equal(((int)ProcStat.Cn).ToString(), Scalar("SELECT ProcStatus FROM procedurelog WHERE ProcNum=3"));
-			plugin.HookAddCode(new FormProcEdit(null ?? new Procedure()), "FormProcEdit.butDelete_Click_end", Procedures.GetOneProc(3, true));
+			plugin.HookAddCode(new FormProcEdit(new Procedure()), "FormProcEdit.butDelete_Click_end", Procedures.GetOneProc(3, true));
 			Assert.Equal("0", Scalar("SELECT COUNT(*) FROM toothinitial"));
 			ToothInitials.SetValue(1, "30", ToothInitialType.Hidden);
 			ToothInitials.SetValue(1, "", ToothInitialType.Hidden);//a mark without a tooth, such as a drawing
