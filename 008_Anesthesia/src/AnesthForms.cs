@@ -127,10 +127,10 @@ namespace Anesthesia {
 
 		///<summary>The printed lines of the selected group (null when none is selected); printed unless quiet.</summary>
 		public string[] Print(bool quiet) {
-			DataRow view = SelectedRow();
-			if (view == null) return null;
+			DataRow row = SelectedRow();
+			if (row == null) return null;
 			string[] lines = { "Rx for " + patCur.FName + " " + patCur.LName + "   " + DateTime.Today.ToShortDateString(), "",
-				view["Rx1"].ToString(), view["Rx2"].ToString(), view["Rx3"].ToString(), view["Rx4"].ToString() };
+				row["Rx1"].ToString(), row["Rx2"].ToString(), row["Rx3"].ToString(), row["Rx4"].ToString() };
 			if (!quiet) {
 				PrintDocument doc = new PrintDocument();
 				doc.PrintPage += (s, e) => e.Graphics.DrawString(string.Join("\r\n", lines), Font, Brushes.Black, 60, 60);
