@@ -20,7 +20,7 @@ Public Class ListenerTests
         Return n
     End Function
 
-    Private Shared Function NewProfile(Optional ackType As Integer = 1) As ListenerProfile
+    Private Shared Function NewProfile(Optional ackType As Integer = ListenerEXMain.WaitForAckTypeEnum.enAlways) As ListenerProfile
         Dim p As New ListenerProfile With {.ProfileShortName = "rp1", .ProfileID = "P1", .ServiceInstance = 4, .IsEnabled = True,
             .HL7PortNumber = FreePort(), .AckType = ackType, .BOMString = "0B", .EOMString = "1C-0D", .SOMString = "0D",
             .APIKeyFile = "no-such-key.xml"}
