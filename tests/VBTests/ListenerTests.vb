@@ -21,10 +21,9 @@ Public Class ListenerTests
     End Function
 
     Private Shared Function NewProfile(Optional ackType As Integer = ListenerEXMain.WaitForAckTypeEnum.enAlways) As ListenerProfile
-        Dim p As New ListenerProfile With {.ProfileShortName = "rp1", .ProfileID = "P1", .ServiceInstance = 4, .IsEnabled = True,
+        Return New ListenerProfile With {.ProfileShortName = "rp1", .ProfileID = "P1", .ServiceInstance = 4, .IsEnabled = True,
             .HL7PortNumber = FreePort(), .AckType = ackType, .BOMString = "0B", .EOMString = "1C-0D", .SOMString = "0D",
             .APIKeyFile = "no-such-key.xml"}
-        Return p
     End Function
 
     ''' <summary>Sends the chunks (one write each) and reads what comes back within the wait.</summary>
