@@ -71,11 +71,11 @@ namespace CSTests
                 var list = types.Split(' ');
                 for (int i = 0; i < list.Length; i++) els.Rows.Add(seg, i + 1, list[i], seg + "-" + (i + 1), "");
             }
-            var types2 = T("HL7_DATATYPEDEFINITIONS", "HL7Type", "BaseType", "ItemGUID", "Description", "Notes");
+            var dataTypes = T("HL7_DATATYPEDEFINITIONS", "HL7Type", "BaseType", "ItemGUID", "Description", "Notes");
             var comps = T("HL7_DATATYPECOMPONENTS", "HL7TYPE", "Component", "ComponentType", "Description", "Notes");
             foreach (var (type, parts) in new[] { ("ST", 1), ("ID", 1), ("IS", 1), ("SI", 1), ("TS", 1), ("HD", 3), ("CM", 3), ("CX", 4), ("XPN", 3) })
             {
-                types2.Rows.Add(type, "ST", type, type, "");
+                dataTypes.Rows.Add(type, "ST", type, type, "");
                 for (int c = 1; c <= parts; c++) comps.Rows.Add(type, c, "ST", type + "." + c, "");
             }
             T("HL7_LUTABLENAMES", "TableName"); T("HL7_LUTABLES", "TableName"); T("HL7_MSGTYPEDEFINITIONS", "MsgType");
