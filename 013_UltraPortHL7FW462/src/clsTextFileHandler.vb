@@ -68,12 +68,7 @@ Friend Class clsTextFileHandler
             Dim temp As Byte() = New Byte(oMet.ItemSize - 1) {}
             '
             'Read the next length bytes into the array
-            Dim intRead As Integer = 0
-            Dim intCount As Integer = 1
-            Do While intRead < temp.Length AndAlso intCount > 0
-                intCount = MyFs.Read(temp, intRead, temp.Length - intRead)
-                intRead += intCount
-            Loop
+            Dim intRead As Integer = ReadFull(temp, temp.Length)
             Return System.Text.Encoding.Default.GetString(temp, 0, intRead)
         Catch ex As Exception
             SetException(ex.Message, "GetMsgString()", 443311)
@@ -304,6 +299,19 @@ Friend Class clsTextFileHandler
         End Get
     End Property
     ''' <summary>
+    ''' Calls Read until intLength bytes are in the buffer or the file ends, and returns the bytes read.
+    ''' </summary>
+    Private Function ReadFull(buffer As Byte(), intLength As Integer) As Integer
+        Dim intRead As Integer = 0
+        Dim intCount As Integer = 1
+        Do While intRead < intLength AndAlso intCount > 0
+            intCount = MyFs.Read(buffer, intRead, intLength - intRead)
+            intRead += intCount
+        Loop
+        Return intRead
+    End Function
+
+    ''' <summary>
     ''' Reads up to lngBlockSize bytes from the current position and advances it. Returns an empty
     ''' string when the file is closed or at its end. A read failure also closes the file.
     ''' </summary>
@@ -324,12 +332,7 @@ Friend Class clsTextFileHandler
             Dim Temp As Byte() = New Byte(lngNextBuffSize) {}
             '
             'Read the next length bytes into the array
-            Dim intRead As Integer = 0
-            Dim intCount As Integer = 1
-            Do While intRead < lngNextBuffSize AndAlso intCount > 0
-                intCount = MyFs.Read(Temp, intRead, lngNextBuffSize - intRead)
-                intRead += intCount
-            Loop
+            Dim intRead As Integer = ReadFull(Temp, lngNextBuffSize)
             '
             'Return the bytes read as a string value, one character per byte (ISO-8859-1), so an
             'index in it is a byte offset in the file; the marker searched for is ASCII

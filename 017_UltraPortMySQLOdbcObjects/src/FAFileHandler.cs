@@ -196,12 +196,7 @@ namespace UltraPortMySQLOdbcObjects
                 // ItemSize comes from FAMapMetric, so the length read depends on how that type
                 // derives size from the start and end positions.
                 byte[] buff = new byte[oMet.ItemSize];
-                int iRead = 0;
-                int iCount;
-                while (iRead < buff.Length && (iCount = this.MyFS.Read(buff, iRead, buff.Length - iRead)) > 0)
-                {
-                    iRead += iCount;
-                }
+                int iRead = InternalTextIO.ReadFull(this.MyFS, buff);
                 ClearErrors();
                 // The positions are byte offsets (see ReadBlock); the message's bytes are decoded
                 // with the system code page (Encoding.Default).
@@ -535,12 +530,7 @@ namespace UltraPortMySQLOdbcObjects
 
                 // otherwise we go ahead with the read.
                 byte[] buffer = new byte[bLeft];
-                int iRead = 0;
-                int iCount;
-                while (iRead < buffer.Length && (iCount = MyFS.Read(buffer, iRead, buffer.Length - iRead)) > 0)
-                {
-                    iRead += iCount;
-                }
+                int iRead = InternalTextIO.ReadFull(MyFS, buffer);
 
 
                 // Only the bytes read are decoded, one character per byte (ISO-8859-1), so an

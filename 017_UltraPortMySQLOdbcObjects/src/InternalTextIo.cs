@@ -370,12 +370,7 @@ namespace UltraPortMySQLOdbcObjects
 
                 // Read is called until the block is full or the stream ends, and the buffer is
                 // trimmed to the bytes actually read.
-                int iRead = 0;
-                int iCount;
-                while (iRead < lTmpBytesRemaining && (iCount = MyFs.Read(myBuffer, iRead, (int)lTmpBytesRemaining - iRead)) > 0)
-                {
-                    iRead += iCount;
-                }
+                int iRead = ReadFull(MyFs, myBuffer);
                 if (iRead < myBuffer.Length) { Array.Resize(ref myBuffer, iRead); }
 
                 return myBuffer;
@@ -387,6 +382,20 @@ namespace UltraPortMySQLOdbcObjects
                 LastException.SetException(ex.Message, "TextIO.ReadBlock()", 84440);
                 return emptyBuffer;
             }
+        }
+
+        /// <summary>
+        /// Calls Read until the buffer is full or the stream ends, and returns the bytes read.
+        /// </summary>
+        internal static int ReadFull(Stream stream, byte[] buffer)
+        {
+            int iRead = 0;
+            int iCount;
+            while (iRead < buffer.Length && (iCount = stream.Read(buffer, iRead, buffer.Length - iRead)) > 0)
+            {
+                iRead += iCount;
+            }
+            return iRead;
         }
 
         string ReadBlockString()
@@ -416,12 +425,7 @@ namespace UltraPortMySQLOdbcObjects
 
                 byte[] myBuffer = new byte[lTmpBytesRemaining];
 
-                int iRead = 0;
-                int iCount;
-                while (iRead < lTmpBytesRemaining && (iCount = MyFs.Read(myBuffer, iRead, (int)lTmpBytesRemaining - iRead)) > 0)
-                {
-                    iRead += iCount;
-                }
+                int iRead = ReadFull(MyFs, myBuffer);
 
                 // The bytes are decoded with myEncoding, which defaults to Encoding.Default, the
                 // system ANSI code page. The encoding overloads replace it for this call and every
