@@ -236,7 +236,7 @@ Class XMLHL7Message
                 If oFieldND.Name = "MSH.1" Then
                     Dim strDelim As String = oFieldND.InnerText
                     If strDelim.Trim.Length = 1 Then
-                        FieldDelimiter = strDelim
+                        FieldDelimiter = strDelim.Trim
                     End If
                     blnIgnce = False
                 End If
@@ -244,7 +244,7 @@ Class XMLHL7Message
                 If oFieldND.Name = "MSH.2" Then
                     Dim strDelim As String = oFieldND.InnerText
                     If strDelim.Trim.Length = 4 Then
-                        EncodingCharacters = strDelim
+                        EncodingCharacters = strDelim.Trim
                     End If
                     blnIgnce = False
                 End If
