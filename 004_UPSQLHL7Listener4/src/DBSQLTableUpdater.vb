@@ -75,6 +75,10 @@ Friend Class DBSQLTableUpdater
                 Case APIKeyPlatform.MySQL
                     mySQLCmd.Dispose()
                     mySQLDA.Dispose()
+                Case APIKeyPlatform.MSSQLOdbc, APIKeyPlatform.MySQLOdbc
+                    ODBCCMDBUILDER.Dispose()
+                    ODBCDA.Dispose()
+                    oDBCCMD.Dispose()
 
             End Select
         Catch ex As Exception
