@@ -149,6 +149,7 @@ Public Class HL7DefinitionDataClass
                 .Category = "NA"
             }
                 splat.Fill(Me)
+                AllDataTypes.Add(splat.DataTypeName, splat)
             End If
             Return True
         Catch ex As Exception
@@ -306,7 +307,7 @@ Public Class HL7DefinitionDataClass
     ''' </summary>
     Friend Function FileTitleSafeString(strValue As String) As String
         Try
-            Return _AlphaNumformat(strValue, " .,?<>('$@!)-_+=^&~`").Trim
+            Return _AlphaNumformat(strValue, " .,('$@!)-_+=^&~`").Trim
         Catch
             Return strValue
         End Try
