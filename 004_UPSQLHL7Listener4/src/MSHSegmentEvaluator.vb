@@ -7,6 +7,7 @@ Friend Class MSHSegmentEvaluator
                 For i As Int32 = 0 To MyEvaluators.GetUpperBound(0)
                     MyEvaluators(i) = New MSHEvaluator(MSHFieldEvalutionOperator.enDontEvaluate, "", "")
                 Next i
+                Exit Sub
             End If
             Dim obHTXML As UltraPortHL7FW462.HTXML = (New UltraPortHL7FW462.UltraPortHL7Controller.HL7Utilities).NewHTXMLDocument
 
@@ -25,6 +26,7 @@ Friend Class MSHSegmentEvaluator
                     MyEvaluators(i) = New MSHEvaluator(MSHFieldEvalutionOperator.enDontEvaluate, "", "")
                 Next
                 SetError("Invalid XML in ValidationsXML")
+                Exit Sub
             End If
             For i As Int32 = 0 To MyEvaluators.GetUpperBound(0)
                 enumOperator = CInt(obHTXML.GetAttribute(o(i), "VTYPE", "0"))
