@@ -607,10 +607,14 @@ Friend Class DBTableInfo
                     oCol.IsInCatalog = False
                     Return (oCol)
                 End If
-                ' _Columns is sorted by uppercase column name, so the index runs alphabetically by
-                ' name. Position 1 is the alphabetically first column, not necessarily the one
-                ' whose OrdinalPosition is 1.
-                Return CType(_Columns.GetByIndex(intindex), DBColumnInfo)
+                ' _Columns is sorted by uppercase column name, so the column is found by its
+                ' OrdinalPosition rather than by its index in the list.
+                For Each oItem As DBColumnInfo In .Values
+                    If oItem.OrdinalPosition = intOrdinalPosition Then Return oItem
+                Next
+                oCol = New DBColumnInfo
+                oCol.IsInCatalog = False
+                Return (oCol)
             End With
         Catch ex As Exception
             Dim oCol As New DBColumnInfo
