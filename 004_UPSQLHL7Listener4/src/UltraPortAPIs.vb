@@ -1098,6 +1098,7 @@ Optional strErrorMethod As String = "",
                                                    My2Connector.LastException.ExceptionNumber)
                     End If
                 End If
+                If Not IsNothing(oTempCommand) Then oTempCommand.CommandText = strCommand
                 Return oTempCommand
             End With
         Catch ex As Exception
@@ -1130,6 +1131,7 @@ Optional strErrorMethod As String = "",
                                                "CreateSQLCommand()",
                                                My1Connector.LastException.ExceptionNumber)
                 End If
+                If Not IsNothing(oTempCommand) Then oTempCommand.CommandText = strCommand
                 Return oTempCommand
             End With
         Catch ex As Exception
