@@ -101,15 +101,18 @@ Class clsAnyDatabaseConnection
                 ' The master table must exist and hold both the APIKey and APIKeyModified fields.
                 ' Item reports whether a field is present.
                 If .SchemaTableInfo(.SchemaMasterTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
                 With .SchemaTableInfo(.SchemaMasterTableName)
                     If .Item("APIKey") = False Then
+                        CloseConnection()
                         SetException("A cursory table check shows that some required tables or fields are missing.", "ValidateSchema()", 43001)
                         Return False
                     End If
                     If .Item("APIKeyModified") = False Then
+                        CloseConnection()
                         SetException("A cursory table check shows that some required tables or fields are missing.", "ValidateSchema()", 43001)
                         Return False
                     End If
@@ -118,6 +121,7 @@ Class clsAnyDatabaseConnection
                 ' Each required table must appear in the catalog. The first missing one stops the
                 ' check with error 43001.
                 If .SchemaTableInfo(.MainTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
@@ -125,36 +129,42 @@ Class clsAnyDatabaseConnection
                 Dim strTableName As String
                 strTableName = .MaintenanceTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
 
                 strTableName = .ManifestTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
 
                 strTableName = .MessageACKSTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
 
                 strTableName = .QueueUsersTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
 
                 strTableName = .QueueUsersAuditTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
 
                 strTableName = .QueueTemplatesTableName
                 If .SchemaTableInfo(strTableName).IsInCatalog = False Then
+                    CloseConnection()
                     SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                     Return False
                 End If
@@ -163,11 +173,13 @@ Class clsAnyDatabaseConnection
                 strTableName = .SchemaSegmentTableName("MSH", 1)
                 With .SchemaTableInfo(strTableName)
                     If .IsInCatalog = False Then
+                        CloseConnection()
                         SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                         Return False
                     End If
 
                     If .Item("MSH_F5_C0") = False Then
+                        CloseConnection()
                         SetException("A cursory table check shows that some required tables are missing.", "ValidateSchema()", 43001)
                         Return False
                     End If
@@ -244,6 +256,7 @@ Class clsAnyDatabaseConnection
                     ' branch.
                     strSQL = "Select * From INFORMATION_SCHEMA.PARAMETERS  Where Specific_Schema = " & SQuote(Me.DatabaseName) & " AND Specific_Name = " & SQuote(StoredProcedureName)
                     SQLProcedureNames = OpenSQLDataTable(strSQL, "SQLProcedureNames")
+                    If Me.IsError Then Return False
 
                     If SQLProcedureNames.Rows.Count <> 1 Then
                         CloseConnection()
