@@ -119,11 +119,12 @@ Module modRegistration
             ' Decoding comes before the FileStream, so invalid base64 returns False without
             ' creating the file.
             Dim bytes As Byte() = Convert.FromBase64String(strBase64)
-            Dim oFile As New FileStream(strFileName, FileMode.Create, FileAccess.Write)
-            Dim bw As New BinaryWriter(oFile)
-            bw.Write(bytes)
-            bw.Close()
-            oFile.Close()
+            Using oFile As New FileStream(strFileName, FileMode.Create, FileAccess.Write)
+                Dim bw As New BinaryWriter(oFile)
+                bw.Write(bytes)
+                bw.Close()
+                oFile.Close()
+            End Using
 
             PUB_CreateBase64File = True
 
