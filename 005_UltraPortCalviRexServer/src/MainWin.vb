@@ -238,6 +238,7 @@ Public Class MainWin
         Dim y As Single = 1.0
         Dim drawFormat As New System.Drawing.StringFormat
         formGraphics.DrawString(drawText, drawFont, drawBrush, x, y, drawFormat)
+        drawFormat.Dispose()
         drawFont.Dispose()
         drawBrush.Dispose()
         formGraphics.Dispose()
@@ -422,6 +423,10 @@ Public Class MainWin
     End Function
 
     Private Sub StartTheInterface()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf StartTheInterface))
+            Exit Sub
+        End If
         Try
             ' Starting always ends any running client first, so Start also acts as a restart.
             If Not KillTheClient() Then
@@ -608,11 +613,11 @@ Public Class MainWin
                     Me.Location = loc
                     Me.TopMost = True
                 Case 2
-                    Dim loc As New Point((s.Width - Me.Width), s.X)
+                    Dim loc As New Point((s.Width - Me.Width), s.Y)
                     Me.Location = loc
                     Me.TopMost = True
                 Case 3
-                    Dim loc As New Point(CInt((s.Width / 2) - (Me.Width / 2)), s.X)
+                    Dim loc As New Point(CInt((s.Width / 2) - (Me.Width / 2)), s.Y)
                     Me.Location = loc
                     Me.TopMost = True
                 Case 4
