@@ -542,13 +542,14 @@ Public Class FrmMain
 
       Dim strTrace As String = ""
 
-      If MyHL7Message.LoadHL7MessageString(sMsgValue) Then
+      Dim oHL7Message As UltraPortCalviRex472.HL7Message = MyHL7CTL.NewHL7Message()
+      If oHL7Message.LoadHL7MessageString(sMsgValue) Then
         ' MSH-10 -  Message Control ID
-        Dim strControlID As String = MyHL7Message.MSH_MessageControlID
+        Dim strControlID As String = oHL7Message.MSH_MessageControlID
         Select Case strControlID
           Case "103"
             ' Get the patient data
-            MyStatusMessage.GetPatientInfo(MyHL7Message)
+            MyStatusMessage.GetPatientInfo(oHL7Message)
             strTrace = "Initializing HL7 Message Received.."
             If MyStatusMessage.PatientID.Length = 0 Then
               strTrace &= "NO PATIENT ID"
@@ -562,7 +563,7 @@ Public Class FrmMain
             ' Keys are looked up in upper case, so MSH10ItemsICareAbout must be keyed in upper
             ' case.
             If MyStatusMessage.MSH10ItemsICareAbout.IndexOfKey(strControlID.ToUpper) >= 0 Then
-              Dim blnHasValues As Boolean = MyStatusMessage.SetMessageValues(MyHL7Message)
+              Dim blnHasValues As Boolean = MyStatusMessage.SetMessageValues(oHL7Message)
               strTrace = "Measurement Message Received.."
               If blnHasValues Then
                 strTrace &= "Has Results!!"
@@ -570,7 +571,6 @@ Public Class FrmMain
                 strTrace &= "No Results"
 
               End If
-              TraceOut(strTrace)
             Else
               strTrace = "HL7 Message Received...Ignored - Invalid Control ID (" & strControlID & ")"
 
@@ -696,8 +696,10 @@ Public Class FrmMain
             ' The queued message is a fresh object parsed from the current text, so later changes
             ' to StatusMessage are not mixed into it.
             If oNewMessage.LoadHL7MessageString(oCurrentMessage.Value) Then
+              SyncLock WaitingHL7Messages
+                WaitingHL7Messages.Add(oNewMessage)
+              End SyncLock
               ChangeLabelText(LabelMessageAdded, "Message Added (" & WaitingHL7Messages.Count.ToString & " waiting)")
-              WaitingHL7Messages.Add(oNewMessage)
               If Not RouterTimer.Enabled Then
                 RouterTimer.Enabled = True
                 RouterTimer.Start()
@@ -841,7 +843,10 @@ Public Class FrmMain
       End If
       Do While WaitingHL7Messages.Count > 0
         With oRouter
-          Dim oMsg As UltraPortCalviRex472.HL7Message = WaitingHL7Messages(0)
+          Dim oMsg As UltraPortCalviRex472.HL7Message
+          SyncLock WaitingHL7Messages
+            oMsg = WaitingHL7Messages(0)
+          End SyncLock
           oMsg.SendToIPAddress = ""
           oMsg.SendToPortNumber = MyProfile.ListenerPort
           If Not .SendHL7Message(oMsg) Then
@@ -856,7 +861,9 @@ Public Class FrmMain
             TotalMessagesSent += 1
             ' A message leaves the queue only after its ACK, so an unacknowledged message stays at
             ' the head of the queue.
-            WaitingHL7Messages.RemoveAt(0) ' REMOVE THE FIST ITEM FROM THE ARRAY. IT'S BEEN MOVED 
+            SyncLock WaitingHL7Messages
+              WaitingHL7Messages.RemoveAt(0) ' REMOVE THE FIST ITEM FROM THE ARRAY. IT'S BEEN MOVED 
+            End SyncLock
           Else
             TraceOut("No ACK was received")
             RouterTimer.Enabled = False
