@@ -388,7 +388,7 @@ Public Class FrmMain
             UpdateLabels()
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error:Startup()")
         End Try
     End Sub
 
