@@ -250,6 +250,7 @@ Public Class RTFBuilder
             ' This blocks until the dialog closes. Any failure is swallowed, so the caller gets no
             ' signal.
             frmShowReport.ShowDialog(objOwnerForm)
+            frmShowReport.Dispose()
         Catch ex As Exception
 
         End Try
@@ -262,6 +263,7 @@ Public Class RTFBuilder
             frmShowReport.strText = ""
             frmShowReport.rtfText = strRTF
             frmShowReport.ShowDialog()
+            frmShowReport.Dispose()
         Catch ex As Exception
 
         End Try
