@@ -67,12 +67,13 @@ Public Class frmChooseAscii
                 Dim intBound As Integer = UBound(bytes)
                 For n = 0 To intBound
                     Dim strHex As String = strList(n)
-                    Dim s As String = "0x" & strHex & " - Ascii(" & bytes(n) & ")"
+                    Dim s As String = "0x" & strHex & " - Ascii(" & Convert.ToInt32(strHex, 16) & ")"
                     Me.TVTo.Nodes.Add(s).Tag = strHex
                 Next
             End If
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "ChooseAscii()", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
