@@ -40,7 +40,7 @@ Friend Class frmChooseProfilesToRun
             Next
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Error!")
         End Try
     End Sub
 
