@@ -207,6 +207,7 @@ Friend Class frmRunLocally
     ''' ParentFormObject must be set before this form is shown, or this handler throws.
     ''' </summary>
     Private Sub frmRunLocally_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        MyFileMaintenanceTimer.Dispose()
         ' Show the parent form
         ParentFormObject.Show()
 
@@ -229,10 +230,10 @@ Friend Class frmRunLocally
                 Else
                     ToolStripButton1.Enabled = False
                     ToolStripButton2.Enabled = True
+                    ' Start File Maintenance right away and then hourly
+                    RunMaintenanceNow()
                 End If
             End With
-            ' Start File Maintenance right away and then hourly
-            RunMaintenanceNow()
         Catch ex As Exception
             MouseOFF()
             MessageBox.Show(ex.Message, "Error!")
@@ -392,6 +393,7 @@ ExitRoutine:
             IAMCLOSING = True
             MyStatusTimer.Enabled = False
             MyDemoTimer.Enabled = False
+            MyFileMaintenanceTimer.Enabled = False
             With MyListeners
                 If .Running Then
                     .StopAllListeners()
