@@ -44,10 +44,10 @@ Public Class MindRayProfile
     ''' </summary>
     Public Sub New(ByVal oTORDENEXController As TORDENEXMindRayController)
         MyTORDENEXController = oTORDENEXController
+        Call Me.LoadData()
         If Not oTORDENEXController.InterfaceIsRunnable Then
             LastException.SetException(oTORDENEXController.LastException)
         End If
-        Call Me.LoadData()
     End Sub
     ''' <summary>
     ''' Each read records an error when the folder is empty or missing. The methods below check this
@@ -210,6 +210,8 @@ Public Class MindRayProfile
             Dim nMeasurementAttributeValue As MindRayMeasurement
             Dim sChildKey As String
             Dim aryChildNodes As XmlNodeList = oRoot.ChildNodes
+            Me.ListOfMeasurements.Clear()
+            MSH10Values.Clear()
             For nIndex = 0 To aryChildNodes.Count - 1
                 ' Every child is cast to XmlElement, so a comment or text node under the root
                 ' throws and ends up as 43009.
