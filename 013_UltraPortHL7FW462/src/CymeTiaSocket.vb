@@ -107,6 +107,7 @@ Friend Class CymeTiaSocket
             m_tmpSocket.BeginSend(bytDataToSend, 0, bytDataToSend.Length, SocketFlags.None, New AsyncCallback(AddressOf onSendComplete), state)
         Catch ex As Exception
             Dim strError As String = ex.Message
+            Throw
         End Try
 
     End Sub
@@ -117,6 +118,7 @@ Friend Class CymeTiaSocket
             m_tmpSocket.Close()
             Return True
         Catch ex As Exception
+            m_tmpSocket.Close()
             Return False
         End Try
     End Function
@@ -129,6 +131,7 @@ Friend Class CymeTiaSocket
             tmpSocket.BeginConnect(remoteEP, New AsyncCallback(AddressOf onConnectionComplete), tmpSocket)
             m_LastActivity = Date.Now
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -180,6 +183,7 @@ Friend Class CymeTiaSocket
                         End If
                         m_recBuffer = Mid$(m_recBuffer, intEOMStart + Len(oParent.EOM))
                         If m_recBuffer.Length > Len(oParent.BOM) And InStr(1, m_recBuffer, oParent.BOM) = 0 Then
+                            strReply = ""
                             RaiseEvent HL7ErrorPacket(m_SocketID, m_recBuffer, strReply)
                             m_recBuffer = ""
                             If strReply.Length > 0 Then
@@ -252,7 +256,7 @@ Friend Class CymeTiaSocket
                     Call ProcessDataReceived()
                 Else
                     If oParent.ReceiveBinaryData = True Then
-                        Dim newArray(intBytesRead) As Byte
+                        Dim newArray(intBytesRead - 1) As Byte
                         Array.Copy(state.Buffer, newArray, intBytesRead)
                         RaiseEvent socketBinaryDataArrival(m_SocketID, newArray, intBytesRead, strReply)
 
@@ -289,6 +293,12 @@ Friend Class CymeTiaSocket
         Dim state As StateObject = CType(ar.AsyncState, StateObject)
         Dim tmpSocket As Socket
         tmpSocket = state.WorkSocket
+        Try
+            tmpSocket.EndSend(ar)
+        Catch ex As Exception
+            Me.Close()
+            Exit Sub
+        End Try
 
         m_LastActivity = Date.Now
 
@@ -296,7 +306,12 @@ Friend Class CymeTiaSocket
 
     Private Sub onConnectionComplete(ByVal ar As IAsyncResult)
         m_tmpSocket = CType(ar.AsyncState, Socket)
-        m_tmpSocket.EndConnect(ar)
+        Try
+            m_tmpSocket.EndConnect(ar)
+        Catch ex As Exception
+            RaiseEvent socketDisconnected("null")
+            Exit Sub
+        End Try
         m_LastActivity = Date.Now
         RaiseEvent socketConnected("null")
 
