@@ -258,7 +258,7 @@ Public Class HL7FileAnalyzer
             Dim lngInstr As Long
             lngInstr = InStrRev(strPathName, ".")
             If lngInstr = 0 Then
-                Local_GetFileExtension = strPathName
+                Local_GetFileExtension = ""
                 Exit Function
             End If
             Local_GetFileExtension = Mid(strPathName, CInt(lngInstr + 1))
@@ -295,9 +295,9 @@ Public Class HL7FileAnalyzer
     ''' </summary>
     Public Function AnalyzeHL7File(strHL7FileName As String) As EHFA_ErrorType
         Try
+            If Me.blnInProcess Then Return EHFA_ErrorType.EHFA_InvalidObjectState
             Me.Clear()
             Dim sFile As String = ""
-            If Me.blnInProcess Then Return EHFA_ErrorType.EHFA_InvalidObjectState
             Me.ClearErrors()
             sFile = strHL7FileName
             Me.MyManager.Clear()
@@ -321,6 +321,7 @@ Public Class HL7FileAnalyzer
                     enLastErrorType = .enError
                     Return enLastErrorType
                 Else
+                    Me.blnInProcess = False
                     Me.enLastErrorType = EHFA_ErrorType.EHFA_NoError
                 End If
             End With
