@@ -543,8 +543,8 @@ Public Class HL7Router
             ' destination.
             If oLookup.HostNameExists(strDNSHostName) = False Then
                 ' not on the network
-                SetException("DNS Host Name [" & strDNSHostName & "] not found on the network", "TestConnectionToDNSHost()", 21344)
                 Clear()
+                SetException("DNS Host Name [" & strDNSHostName & "] not found on the network", "TestConnectionToDNSHost()", 21344)
                 Return False
             Else
                 strIPAddress = oLookup.LookupHostName(strDNSHostName)
@@ -573,7 +573,9 @@ Public Class HL7Router
             Clear()
             If OpenConnectionToListener(strSendToIPAddress, nPortNumber, True) = False Then
                 ' could not open it so return false. 
+                Dim strLastError As String = LastError
                 Clear()
+                SetException(strLastError, "TestConnection()")
                 Return False
             Else
                 ' the connection is good so close it and return true
