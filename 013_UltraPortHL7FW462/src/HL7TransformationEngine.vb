@@ -13,7 +13,7 @@ Friend Class HL7TransformationEngine
         ''' distinct from one another so the second pass maps each one back to exactly one new
         ''' delimiter.
         ''' </summary>
-        Public Property rpComponent As String = Chr(0) & Chr(0) & Chr(0)
+        Public Property rpComponent As String = Chr(0) & Chr(6) & Chr(0)
         Public Property rpRepeat As String = Chr(0) & Chr(1) & Chr(0)
         Public Property rpEscape As String = Chr(0) & Chr(2) & Chr(0)
         Public Property rpSubComponent As String = Chr(0) & Chr(3) & Chr(0)
@@ -37,7 +37,7 @@ Friend Class HL7TransformationEngine
             strField = strFieldValue
             strSegment = strSegmentValue
             If Len(strEncoding) = 4 Then
-                strEncodingCharacters = strEncodingCharacters
+                strEncodingCharacters = strEncoding
                 strComponent = Left(strEncoding, 1)
                 strSubComponent = Right(strEncoding, 1)
                 strRepeat = Mid(strEncoding, 2, 1)
@@ -220,7 +220,7 @@ Friend Class HL7TransformationEngine
                 End If
                 'Create the parameter array
                 Dim strp() As String = Split(ParmListString, ",")
-                If UBound(strp) > _Parms.Count Then
+                If UBound(strp) >= _Parms.Count Then
                     ValidationError = "You have entered too many parameters"
                     'Not treated as an error
                 End If
@@ -1538,7 +1538,7 @@ Friend Class HL7TransformationEngine
                     ' would change the meaning of saved scripts.
                     oMacro.oSearchAtom.SearchOperator = CType(CInt(.GetAttribute(nlstMacros.Item(i), "SEARCHOPERATOR", "0")), HL7SearchOperatorENUM)
                     oMacro.oSearchAtom.SetValues(.GetAttribute(nlstMacros.Item(i), "SEARCHPARMS", ""))
-                    oMacro.oSearchAtom.SearchAllRepeatingSegments = CBool(.GetAttribute(nlstMacros.Item(i), "SEARCHALLINSTANCES", "0"))
+                    oMacro.oSearchAtom.SearchAllRepeatingFields = CBool(.GetAttribute(nlstMacros.Item(i), "SEARCHALLINSTANCES", "0"))
                     oMacro.oSearchAtom.Segment = oMacro.SegmentName
                     oMacro.oSearchAtom.Field = oMacro.FieldNumber
                     oMacro.oSearchAtom.Component = oMacro.ComponentNumber
@@ -2117,7 +2117,6 @@ Friend Class HL7TransformationEngine
             While Len(strResp) <= intLength
                 Dim intPos As Integer = _ParentController.Utilities.RandomInteger(1, 26)
                 strResp = strResp & Mid(sUPPERCASE, intPos, 1)
-                strResp = strResp & intPos.ToString
             End While
             ' Lower-casing happens before the cut to intLength; the result is cut to at most
             ' intLength characters.
@@ -2199,9 +2198,9 @@ Start:
                 strResp = dtTemp.ToString("yyyyMMdd")
                 Return strResp
             ElseIf nDays < intMinYears Then
-                dtTemp = DateAdd(DateInterval.Month, 1, dtTemp)
-            ElseIf nDays > intMaxYears Then
                 dtTemp = DateAdd(DateInterval.Month, -1, dtTemp)
+            ElseIf nDays > intMaxYears Then
+                dtTemp = DateAdd(DateInterval.Month, 1, dtTemp)
             End If
             nDays = DateDiff(DateInterval.Year, dtTemp, Date.Now)
             ' A year difference below zero means the date has moved past today, so today's date is
