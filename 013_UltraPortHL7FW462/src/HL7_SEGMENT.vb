@@ -63,6 +63,7 @@ Public Class HL7Segment
             ' _ParentMessage before any name is stored.
             If Not ParentMessage.ParentHL7Controller.Utilities.StringIsAlphaNumeric(strValue) Then
                 SetException("Invalid Segment Name [" & value & "]", "SegmentName.Set()", _InValidPropertyErrorNumber)
+                Exit Property
             End If
             _SegmentName = strValue
 
@@ -162,7 +163,7 @@ Public Class HL7Segment
                 ' Each new field gets key Count + 1, so this assumes keys 1 to Count already
                 ' exist. A key clash makes Add throw, which is caught below and reported as False.
                 ' Starting from 3 fields, padding to 5 adds fields 4 and 5.
-                Do While .Count <= MaxFields
+                Do While .Count < MaxFields
                     Dim oField As New HL7Field(Me)
                     oField.Index = .Count + 1
                     .Add(oField.Index, oField)
@@ -533,6 +534,7 @@ Public Class HL7Field
         If nIndex >= 0 AndAlso Instance <= _Instances.Count Then
             If _Instances.Count = 1 Then
                 SetException("You cannot remove the only field instance.")
+                Exit Sub
             End If
             _Instances.RemoveAt(nIndex)
         End If
@@ -695,7 +697,7 @@ Public Class HL7Field
                 ' Adds repeats with one empty component until there are MaxInstances; from 1
                 ' repeat, padding to 3 adds two. The callers in this class call it only when the
                 ' field has fewer repeats than requested.
-                Do Until .Count > MaxInstances
+                Do Until .Count >= MaxInstances
                     Dim oComponentCollection As New List(Of HL7Component)
                     Dim oComponent As New HL7Component(Me)
                     oComponentCollection.Add(oComponent)
