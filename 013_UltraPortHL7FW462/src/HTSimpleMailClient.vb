@@ -112,7 +112,7 @@ Public Class HTSimpleMailClient
             End If
 
             'Instantiate the client.
-            Dim smtpClient = New SmtpClient
+            Using smtpClient As New SmtpClient
 
             ' We also need to pass in our username and password.
 
@@ -122,7 +122,7 @@ Public Class HTSimpleMailClient
             smtpClient.EnableSsl = RequireSSL
 
             'Next we tell this email where to go and what to say.
-            Dim msg As New MailMessage()
+            Using msg As New MailMessage()
             ' The display name is encoded as UTF-8 so non-ASCII names survive in the header.
             msg.From = New MailAddress(FromEmailAddress,
                     FromEmailDisplayName, System.Text.Encoding.UTF8)
@@ -140,6 +140,8 @@ Public Class HTSimpleMailClient
             ' Send is synchronous. A rejected login or a refused recipient throws here and is
             ' reported as error 800431.
             smtpClient.Send(msg)
+            End Using
+            End Using
 
             'The following is a hack that will wait for the email to be sent.
             Dim oStart As Date = Date.Now.AddSeconds(1)
@@ -208,7 +210,7 @@ Public Class HTSimpleMailClient
             End If
 
             'Instantiate the client.
-            Dim smtpClient = New SmtpClient
+            Using smtpClient As New SmtpClient
 
             ' We also need to pass in our username and password.
 
@@ -218,7 +220,7 @@ Public Class HTSimpleMailClient
             smtpClient.EnableSsl = RequireSSL
 
             'Next we tell this email where to go and what to say.
-            Dim msg As New MailMessage()
+            Using msg As New MailMessage()
             msg.From = New MailAddress(FromEmailAddress,
                     FromEmailDisplayName, System.Text.Encoding.UTF8)
             '
@@ -237,6 +239,8 @@ Public Class HTSimpleMailClient
             Dim att As New System.Net.Mail.Attachment(AttachmentFileName)
             msg.Attachments.Add(att)
             smtpClient.Send(msg)
+            End Using
+            End Using
 
             'The following is a hack that will wait for the email to be sent.
             Dim oStart As Date = Date.Now.AddSeconds(1)
