@@ -44,12 +44,15 @@ Friend Class InternalHL7AckObject
         End If
         ' After the end marker is found, later pieces are ignored until Clear.
         If Not HasEOM Then
-            Pos = InStr(WorkString, EOM)
+            Dim Tail As String = ""
+            If SB.Length > 0 AndAlso Len(EOM) > 1 Then Tail = Right(SB.ToString(), Len(EOM) - 1)
+            Pos = InStr(Tail & WorkString, EOM)
             If Pos = 0 Then
                 ShouldAdd = True
             Else
                 HasEOM = True
                 ShouldAdd = True
+                Pos = Pos - Len(Tail)
                 ' Text after the end marker in the same piece is dropped; e.g. EOM at Pos 5 with
                 ' length 2 keeps characters 1 to 6.
                 If Pos + Len(EOM) - 1 < Len(WorkString) Then
