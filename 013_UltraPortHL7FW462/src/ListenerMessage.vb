@@ -278,7 +278,8 @@ Friend Class ListenerMessage
                 CallBackFD & HL7MSH_MessageDate & CallBackFD & HL7MSH_Security & _
                 CallBackFD & HL7MSH_MessageType & CallBackFD & HL7MSH_MessageEvent & _
                 CallBackFD & HL7MSH_ControlID & CallBackFD & HL7MSH_ProcessingID & _
-                CallBackFD & HL7MSH_HL7Version & CallBackFD & HL7MSH_Field15 & CallBackFD & HL7MSH_Field16 & CallBackFD & CallBackSD
+                CallBackFD & HL7MSH_HL7Version & CallBackFD & HL7MSH_SequenceNumber & CallBackFD & HL7MSH_ContinuationPointer & _
+                CallBackFD & HL7MSH_Field15 & CallBackFD & HL7MSH_Field16 & CallBackFD & HL7MSH_Field17 & CallBackFD & HL7MSH_Field18 & CallBackFD & CallBackSD
             strSection = strSection & strWork
 
             strWork = ACKMSH_SendingApplication & CallBackFD & ACKMSH_SendingFacility & _
@@ -910,14 +911,16 @@ Friend Class ListenerMessage
                 System.IO.File.Delete(strFileName)
                 If IsFile(strFileName) Then Throw New Exception("Error overwriting " & strFileName)
             End If
-            Dim fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
-            Dim bWriter As New System.IO.BinaryWriter(fsOutFile)
-            ' Writing the char array sends only the characters, in BinaryWriter's default UTF-8,
-            ' without the length prefix Write(String) would add. Characters above 127 take more
-            ' than one byte, so the file can differ from ThisHL7MessageArray.
-            bWriter.Write(ThisCallBackReply.ToCharArray)
-            bWriter.Close()
-            fsOutFile.Close()
+            Using fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
+                Using bWriter As New System.IO.BinaryWriter(fsOutFile)
+                    ' Writing the char array sends only the characters, in BinaryWriter's default UTF-8,
+                    ' without the length prefix Write(String) would add. Characters above 127 take more
+                    ' than one byte, so the file can differ from ThisHL7MessageArray.
+                    bWriter.Write(ThisCallBackReply.ToCharArray)
+                    bWriter.Close()
+                End Using
+                fsOutFile.Close()
+            End Using
             Return True
 
         Catch ex As Exception
@@ -947,11 +950,13 @@ Friend Class ListenerMessage
                 System.IO.File.Delete(strFileName)
                 If IsFile(strFileName) Then Throw New Exception("Error overwriting " & strFileName)
             End If
-            Dim fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
-            Dim bWriter As New System.IO.BinaryWriter(fsOutFile)
-            bWriter.Write(ThisCallBack.ToCharArray)
-            bWriter.Close()
-            fsOutFile.Close()
+            Using fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
+                Using bWriter As New System.IO.BinaryWriter(fsOutFile)
+                    bWriter.Write(ThisCallBack.ToCharArray)
+                    bWriter.Close()
+                End Using
+                fsOutFile.Close()
+            End Using
             Return True
 
         Catch ex As Exception
@@ -974,11 +979,13 @@ Friend Class ListenerMessage
                 System.IO.File.Delete(strFileName)
                 If IsFile(strFileName) Then Throw New Exception("Error overwriting " & strFileName)
             End If
-            Dim fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
-            Dim bWriter As New System.IO.BinaryWriter(fsOutFile)
-            bWriter.Write(ThisAcknowledgement.ToCharArray)
-            bWriter.Close()
-            fsOutFile.Close()
+            Using fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
+                Using bWriter As New System.IO.BinaryWriter(fsOutFile)
+                    bWriter.Write(ThisAcknowledgement.ToCharArray)
+                    bWriter.Close()
+                End Using
+                fsOutFile.Close()
+            End Using
             Return True
 
         Catch ex As Exception
@@ -1002,11 +1009,13 @@ Friend Class ListenerMessage
                 System.IO.File.Delete(strFileName)
                 If IsFile(strFileName) Then Throw New Exception("Error overwriting " & strFileName)
             End If
-            Dim fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
-            Dim bWriter As New System.IO.BinaryWriter(fsOutFile)
-            bWriter.Write(ThisHL7Message.ToCharArray)
-            bWriter.Close()
-            fsOutFile.Close()
+            Using fsOutFile As New System.IO.FileStream(strFileName, IO.FileMode.Create, IO.FileAccess.Write)
+                Using bWriter As New System.IO.BinaryWriter(fsOutFile)
+                    bWriter.Write(ThisHL7Message.ToCharArray)
+                    bWriter.Close()
+                End Using
+                fsOutFile.Close()
+            End Using
             Return True
 
         Catch ex As Exception
@@ -1222,8 +1231,8 @@ Friend Class ListenerMessage
                 HL7MSH_MessageType = aHL7Message(0)
                 HL7MSH_MessageEvent = aHL7Message(1)
             Else
-                HL7MSH_MessageType = aHL7Message(0)
-                HL7MSH_MessageEvent = aHL7Message(1)
+                HL7MSH_MessageType = ""
+                HL7MSH_MessageEvent = ""
             End If
 
             ACKMSH_HL7Version = HL7MSH_HL7Version
