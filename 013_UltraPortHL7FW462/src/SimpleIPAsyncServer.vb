@@ -45,6 +45,11 @@ Class SimpleIPAsyncServer
             oMainSocket.BeginAccept(New AsyncCallback(AddressOf onIncomingConnection), oMainSocket)
             Return True
         Catch ex As Exception
+            Try
+                oMainSocket.Close()
+            Catch
+            End Try
+            oMainSocket = Nothing
             Return False
         End Try
     End Function
@@ -80,6 +85,14 @@ Class SimpleIPAsyncServer
 
 
         Catch ex As Exception
+            ' Keep accepting after a single failed connection unless the server is closing.
+            If m_Close = False Then
+                Try
+                    Dim oListenSocket As Socket = CType(ar.AsyncState, Socket)
+                    oListenSocket.BeginAccept(New AsyncCallback(AddressOf onIncomingConnection), oListenSocket)
+                Catch
+                End Try
+            End If
         End Try
     End Sub
 
