@@ -89,6 +89,7 @@ Class SimpleIPSocket
             tmpSocket.BeginConnect(ep, New AsyncCallback(AddressOf onConnectionComplete), tmpSocket)
             m_LastActivity = Now()
         Catch ex As System.Exception
+            Throw
         End Try
     End Sub
     Public Function GetRandomNum() As Integer
@@ -172,13 +173,23 @@ Class SimpleIPSocket
     Private Sub onSendComplete(ByVal ar As IAsyncResult)
         Dim cState As StateObject = CType(ar.AsyncState, StateObject)
         Dim clientSocket As Socket = cState.WorkSocket
+        Try
+            clientSocket.EndSend(ar)
+        Catch ex As System.Exception
+            Exit Sub
+        End Try
 
         'Update latest socket activity time
         m_LastActivity = Now()
     End Sub
     Private Sub onConnectionComplete(ByVal ar As IAsyncResult)
         m_tmpSocket = CType(ar.AsyncState, Socket)
-        m_tmpSocket.EndConnect(ar)
+        Try
+            m_tmpSocket.EndConnect(ar)
+        Catch ex As System.Exception
+            RaiseEvent socketDisconnected(m_SocketID)
+            Exit Sub
+        End Try
         m_LastActivity = Now()
         ' Outgoing sockets get no SocketID from their constructor, so the literal "null" is
         ' raised.
