@@ -125,7 +125,9 @@ Class SimpleIPSocketController
     Public Function Add(ByVal tmp_Socket As SimpleIPSocket) As Boolean
         Try
 
-            m_SocketCol.Add(tmp_Socket.SocketID, tmp_Socket)
+            SyncLock MyLockObject
+                m_SocketCol.Add(tmp_Socket.SocketID, tmp_Socket)
+            End SyncLock
 
             AddHandler tmp_Socket.socketDisconnected, AddressOf SocketDisconnected
             AddHandler tmp_Socket.socketDataArrival, AddressOf SocketDataArrival
@@ -204,7 +206,9 @@ Class SimpleIPSocketController
     ''' </summary>
     Private Sub SocketDisconnected(ByVal SocketID As String)
         Me.Close(SocketID)
-        m_SocketCol.Remove(SocketID)
+        SyncLock MyLockObject
+            m_SocketCol.Remove(SocketID)
+        End SyncLock
         RaiseEvent onSocketDisconnected(SocketID)
     End Sub
 
