@@ -106,6 +106,8 @@ Public Class SimpleSender
                 ' Opens the connection on demand with the same port-only or address rule as
                 ' Connect. Earlier errors are not cleared first.
                 If .Connected = False Then
+                    .IP_PacketSize = PacketSize
+                    .ConnectionTimeOut = ConnectionTimeout
                     If IPAddress.Length = 0 Then
                         '   Make the TCP/IP connection from this client instance until 
                         '   something within the host calls .Disconnect.
