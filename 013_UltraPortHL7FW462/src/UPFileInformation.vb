@@ -180,6 +180,7 @@ Public Class UPFileInformation
                     Return lstMessages
                 End If
                 If _Cancelled Then
+                    ClearFileAnalyzer()
                     Return lstMessages
                 End If
                 ' Every early return and failure here gives an empty list. LastAnalysisError
@@ -262,7 +263,10 @@ Public Class UPFileInformation
                 End If
                 ' Overwrite is done as delete-then-copy. If the delete fails, the copy is not
                 ' attempted and False is returned.
-                If Not FileToCopyTo.DeleteFile() Then Return False
+                If Not FileToCopyTo.DeleteFile() Then
+                    SetException(FileToCopyTo.LastError, "CopyToFile()")
+                    Return False
+                End If
             End If
             ' This File.Copy overload throws if the target exists, for example if it appears
             ' after the delete above. The Catch below turns that into a False return.
@@ -307,7 +311,10 @@ Public Class UPFileInformation
                     SetException("Destionation File Already Exists!", "CopyToFolder()", 3013994)
                     Return False
                 End If
-                If oNewFileCopy.DeleteFile = False Then Return False
+                If oNewFileCopy.DeleteFile = False Then
+                    SetException(oNewFileCopy.LastError, "CopyToFolder()")
+                    Return False
+                End If
             End If
             System.IO.File.Copy(Me.FileName, oNewFileCopy.FileName)
             If Not oNewFileCopy.Exists Then
