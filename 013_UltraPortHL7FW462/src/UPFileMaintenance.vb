@@ -103,6 +103,7 @@ Public Class UPFileMaintenance
 
         End Sub
         Private _IsRunning As Boolean
+        Private ReadOnly MyRunLock As New Object()
         Public ReadOnly Property IsRunning() As Boolean
             Get
                 Return _IsRunning
@@ -202,6 +203,9 @@ Public Class UPFileMaintenance
         ''' </summary>
         Private Sub MyWorkTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles MyWorkTimer.Elapsed
             Dim k As Integer = 0
+            ' While an earlier run still holds the lock the timer stays on, so this run begins at
+            ' a later tick and never alongside it.
+            If Not Threading.Monitor.TryEnter(MyRunLock) Then Return
             Try
                 ' Disabling the timer first makes each StartProcessing produce one run, not one
                 ' per second.
@@ -288,8 +292,10 @@ Public Class UPFileMaintenance
             Catch ex As Exception
                 RaiseEvent SystemError(Me.MyHandle, "Error Processing: " & ex.Message)
                 Me.StopProcessing()
+            Finally
+                _IsRunning = False
+                Threading.Monitor.Exit(MyRunLock)
             End Try
-            _IsRunning = False
 
         End Sub
 
@@ -350,14 +356,14 @@ Public Class UPFileMaintenance
         Try
             ClearErrors()
             IAMSTOPPING = True
-            ' With no worker running there is nothing to signal, and the call succeeds.
-            If Not IsRunning Then
+            ' With no workers there is nothing to signal, and the call succeeds.
+            If MyListOfWorkers.Count = 0 Then
                 Return True
             End If
 
             For k = 0 To MyListOfWorkers.Count - 1
                 With MyListOfWorkers.Item(MyListOfWorkers.Keys.Item(k))
-                    If .IsRunning Then
+                    If Not .IAMSTOPPING Then
                         .StopProcessing()
                     End If
                 End With
