@@ -179,15 +179,14 @@ Public Class UPFileWatcher
 
         End Try
     End Sub
+    Private intTickRunning As Integer = 0
     Private Sub MyTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles MyTimer.Elapsed
         ' Ticks can overlap when a check outlasts the interval. This flag skips a tick while an
         ' earlier one is still checking.
-        Static blnIsRunning As Boolean = False
         Try
-            If blnIsRunning = True Then Exit Sub
-            blnIsRunning = True
+            If System.Threading.Interlocked.CompareExchange(intTickRunning, 1, 0) <> 0 Then Exit Sub
             If blnDONOTHING = True Then
-                blnIsRunning = False
+                System.Threading.Interlocked.Exchange(intTickRunning, 0)
                 Exit Sub
             End If
             DoTheMonitor()
@@ -195,7 +194,7 @@ Public Class UPFileWatcher
             'DO NOTHING
         End Try
         ' Cleared outside the Try so an exception cannot leave later ticks skipped.
-        blnIsRunning = False
+        System.Threading.Interlocked.Exchange(intTickRunning, 0)
 
     End Sub
     Public ReadOnly Property IsRunning As Boolean
