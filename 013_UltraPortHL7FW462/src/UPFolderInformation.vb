@@ -145,7 +145,7 @@ Public Class UPFolderInformation
         Try
             If Exists = False Then Return New List(Of UPFolderInformation)
             Dim UPFL As New List(Of UPFolderInformation)
-            Dim FolderArray As String() = Directory.GetDirectories(FolderPath, "*", System.IO.SearchOption.AllDirectories)
+            Dim FolderArray As String() = Local_GetReadableDescendants(FolderPath).ToArray
             Const FolderLen As Short = 0
             Dim h As Integer = 0
 
@@ -163,6 +163,20 @@ Public Class UPFolderInformation
         Catch ex As Exception
             Return New List(Of UPFolderInformation)
         End Try
+    End Function
+    Private Function Local_GetReadableDescendants(ByVal strFolder As String) As List(Of String)
+        Dim Found As New List(Of String)
+        Dim Children As String()
+        Try
+            Children = Directory.GetDirectories(strFolder, "*", System.IO.SearchOption.TopDirectoryOnly)
+        Catch ex As Exception
+            Return Found
+        End Try
+        For Each strChild As String In Children
+            Found.Add(strChild)
+            Found.AddRange(Local_GetReadableDescendants(strChild))
+        Next
+        Return Found
     End Function
     Public Function GetChildFolders() As List(Of UPFolderInformation)
         Try
