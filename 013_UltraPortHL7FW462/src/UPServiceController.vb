@@ -110,7 +110,11 @@ Public Class UPServiceController
             End If
             Dim svc As ServiceController = GetServiceController()
             If IsNothing(svc) Then Return False
-            svc.Start(StartingArguments)
+            If ServiceState = UPServiceStateEnum.Paused Then
+                svc.Continue()
+            Else
+                svc.Start(StartingArguments)
+            End If
             Dim dtEstTimeOut As DateTime = DateTime.Now.AddSeconds(Me.StartStopTimeOut)
             Dim nCount As Integer = 0
             Do While True
@@ -142,7 +146,11 @@ Public Class UPServiceController
             End If
             Dim svc As ServiceController = GetServiceController()
             If IsNothing(svc) Then Return False
-            svc.Start()
+            If ServiceState = UPServiceStateEnum.Paused Then
+                svc.Continue()
+            Else
+                svc.Start()
+            End If
             Dim dtEstTimeOut As DateTime = DateTime.Now.AddSeconds(Me.StartStopTimeOut)
             Dim nCount As Integer = 0
             Do While True
@@ -374,12 +382,12 @@ Public Class UPServiceController
             ' Enumerates every installed service through WMI and matches the name exactly, case
             ' included.
             For Each o As ManagementBaseObject In oClass.GetInstances()
-                Dim sName As String = o("ServiceName").ToString
+                Dim sName As String = o("Name").ToString
                 If sName = svc.ServiceName Then
                     Dim strPath = CStr(o.GetPropertyValue("PathName"))
                     If strPath.Length > 0 Then
                         strPath = _ParentController.Utilities.AddABackSlash(strPath)
-                        sList.Add(sName)
+                        sList.Add(strPath)
                     End If
                 End If
             Next
@@ -421,7 +429,7 @@ Public Class UPServiceController
                 End If
                 ' The timestamp records the attempt, even if the WMI part below fails.
                 _LastRefreshed = DateTime.Now
-                Dim svc As ServiceController = New ServiceController(Me.ServiceName)
+                Using svc As ServiceController = New ServiceController(Me.ServiceName)
                 If IsNothing(svc) Then
                     Clear()
                     Return True
@@ -464,7 +472,7 @@ Public Class UPServiceController
                     ' break the object path.
                     Dim oTest As ManagementObject = New ManagementObject("Win32_Service.Name=" & local_Squote(svc.ServiceName))
                     oTest.Get()
-                    _Description = oTest.Item("Description").ToString
+                    _Description = Convert.ToString(oTest.Item("Description"))
                     _StartMode = oTest.Item("StartMode").ToString
                     ' PathName is the full command line, usually with the executable in quotes.
                     _ServicePath = oTest.GetPropertyValue("PathName").ToString
@@ -483,6 +491,7 @@ Public Class UPServiceController
                     _StartMode = "Unknown"
                     _ServicePath = ""
                 End Try
+                End Using
 
             Catch ex As Exception
                 SetException(ex.Message, "Refresh()", 123311)
