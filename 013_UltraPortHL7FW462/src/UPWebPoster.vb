@@ -319,6 +319,10 @@ Public Class UPWebPoster
                 Call SetException(ex.Message, "PostDataToService()", 1234512)
                 ResponseXML = LastExceptionXML()
             End If
+        Finally
+            If MyWebClient IsNot Nothing Then
+                MyWebClient.Dispose()
+            End If
         End Try
 
     End Sub
