@@ -339,6 +339,9 @@ Public Class UPWebSiteChecker
                 End If
             Catch ex As WebException
                 SetException(ex.Message, "VerifyWebsite()", 366123)
+                If Not IsNothing(ex.Response) Then
+                    ex.Response.Close()
+                End If
                 Me._IsOnline = False
                 Me._LastVerified = Now
                 If Not IsNothing(Me.res) Then
