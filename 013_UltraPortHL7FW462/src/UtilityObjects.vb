@@ -159,7 +159,7 @@ Public Class RandomDataClass
             If MyStreetNames.Count = 0 Then MyStreetNames = LoadStreetNamesIntoSortedList()
             Dim intLoercase As Integer = 1
             Dim intUppercase As Integer = MyStreetNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase + 1) - 1)
             Return MyStreetNames(intRandomIndex)
         Catch ex As Exception
             ' On any failure a fixed name is returned, so callers always get a non-empty value.
@@ -262,7 +262,7 @@ Public Class RandomDataClass
             'Find a random entry in the existing array
             Dim intLoercase As Integer = 1
             Dim intUppercase As Integer = MyCityNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase + 1) - 1)
             Return MyCityNames(intRandomIndex)
         Catch ex As Exception
             Return "Los Angeles"
@@ -277,7 +277,7 @@ Public Class RandomDataClass
             'Find a random entry in the existing array
             Dim intLoercase As Integer = 1
             Dim intUppercase As Integer = MyFemaleFirstNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase + 1) - 1)
             Return MyFemaleFirstNames(intRandomIndex)
         Catch ex As Exception
             Return "Sarah"
@@ -291,7 +291,7 @@ Public Class RandomDataClass
             'Find a random entry in the existing array
             Dim intLoercase As Integer = 1
             Dim intUppercase As Integer = MyMaleFirstNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase + 1) - 1)
             Return MyMaleFirstNames(intRandomIndex)
         Catch ex As Exception
             Return "Frank"
@@ -304,7 +304,7 @@ Public Class RandomDataClass
             'Find a random entry in the existing array
             Dim intLoercase As Integer = 1
             Dim intUppercase As Integer = MyFirstNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLoercase, intUppercase + 1) - 1)
             Return MyFirstNames(intRandomIndex)
         Catch ex As Exception
             Return "John"
@@ -317,7 +317,7 @@ Public Class RandomDataClass
             'Find a random entry in the existing array
             Dim intLowercase As Integer = 1
             Dim intUppercase As Integer = MyLastNames.Count
-            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLowercase, intUppercase) - 1)
+            Dim intRandomIndex As Integer = (MyRandomGenerator.Next(intLowercase, intUppercase + 1) - 1)
             Return MyLastNames(intRandomIndex)
         Catch ex As Exception
             Return "Smith"
@@ -461,6 +461,7 @@ Public Class UltraPortThreadSafeSequence
         _StartValue = intStartingValue
         _MaxValue = intMaximumValue
         _Value = intStartingValue
+        _PadLength = Len(_MaxValue.ToString)
     End Sub
 
     Public Sub New(ByVal intMaximumValue As Integer)
