@@ -38,7 +38,7 @@ Partial Friend Class clsHL7Mapper
             Dim objmetric As clsMapMetric
 
             With MyMetrics
-                If index < 0 Or index > .Count Then
+                If index < 1 Or index > .Count Then
                     SetException("Message Index " & index.ToString & " not found", "GetHL7MessageString()", 632462)
                     Return ""
                 End If
