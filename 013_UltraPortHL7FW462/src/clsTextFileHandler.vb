@@ -205,6 +205,7 @@ Friend Class clsTextFileHandler
             Loop
             ' A file with no marker is reported as FileHasNoMessages, not as a system error.
             If oMetricArray.Count = 0 Then
+                If enError = HL7FileAnalyzer.EHFA_ErrorType.EHFA_SystemError Then Return oMetricArray
                 SetException("File contains no HL7 messages.", "FindMarkers()", 9001231)
                 enError = HL7FileAnalyzer.EHFA_ErrorType.EHFA_FileHasNoMessages
                 Return oMetricArray
@@ -233,7 +234,7 @@ Friend Class clsTextFileHandler
             If MyMaxLoad > 0 Then
                 If oMetricArray.Count > MyMaxLoad Then
                     Dim intItemsToRemove As Integer = oMetricArray.Count - MyMaxLoad
-                    oMetricArray.RemoveRange(MyMaxLoad - 1, intItemsToRemove)
+                    oMetricArray.RemoveRange(MyMaxLoad, intItemsToRemove)
                 End If
             End If
             '
@@ -329,7 +330,7 @@ Friend Class clsTextFileHandler
             If lngNextBuffSize > lngBlockSize Then lngNextBuffSize = lngBlockSize
             '
             'Read the block into the array
-            Dim Temp As Byte() = New Byte(lngNextBuffSize) {}
+            Dim Temp As Byte() = New Byte(lngNextBuffSize - 1) {}
             '
             'Read the next length bytes into the array
             Dim intRead As Integer = ReadFull(Temp, lngNextBuffSize)
@@ -368,8 +369,8 @@ Friend Class clsTextFileHandler
                                   FileMode.Open, FileAccess.Read, FileShare.None)
             Catch ex As Exception
                 Clear()
-                enError = HL7FileAnalyzer.EHFA_ErrorType.EHFA_FileAccessError
                 SetException("File Access Error", "OpenHL7File()", 33212)
+                enError = HL7FileAnalyzer.EHFA_ErrorType.EHFA_FileAccessError
                 Return False
             End Try
             '
