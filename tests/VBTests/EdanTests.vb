@@ -101,6 +101,14 @@ Public Class EdanTests
     End Sub
 
     <Fact>
+    Public Sub XmlToHL7_DelimitersInIndentedXml_LeaveOutTheWhitespace()
+        Dim m As New UPEdanClient.XMLHL7Message(Doc.Replace("<MSH>", "<MSH>" & vbLf & "  <MSH.1>" & vbLf & "    |" & vbLf & "  </MSH.1>" & vbLf & "  <MSH.2> ^~\&amp; </MSH.2>"), Ctl)
+        Assert.True(m.BuildHL7(), m.LastError)
+        Assert.StartsWith("MSH|^~\&|EDAN|", m.HL7String)
+        Assert.Contains(vbCr & "OBX||NM|HR||72|", m.HL7String)
+    End Sub
+
+    <Fact>
     Public Sub Server_BehindTheKeyCheck_RunsTheClientAndSendsTheFilteredMessage()
         Dim monitor As TcpListener = StartMonitor()
         Dim sql As New TcpListener(IPAddress.Loopback, 0) : sql.Start()
