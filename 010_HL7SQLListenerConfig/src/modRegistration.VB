@@ -98,11 +98,12 @@ Module modRegistration
             Dim buffer() As Byte
             buffer = System.Convert.FromBase64String(strBase64)
 
-            Dim oFileWriter As New FileStream(strFileName, FileMode.Create, FileAccess.Write)
-            Dim binWriter As New BinaryWriter(oFileWriter)
-            binWriter.Write(buffer)
-            binWriter.Close()
-            oFileWriter.Close()
+            Using oFileWriter As New FileStream(strFileName, FileMode.Create, FileAccess.Write)
+                Dim binWriter As New BinaryWriter(oFileWriter)
+                binWriter.Write(buffer)
+                binWriter.Close()
+                oFileWriter.Close()
+            End Using
             Return True
 
         Catch ex As Exception
