@@ -80,6 +80,10 @@ Friend Class DBSQLTableUpdater
          ElseIf obANY.SchemaType = APIKeyPlatform.MySQL Then
             mySQLCmd.Dispose()
             mySQLDA.Dispose()
+         ElseIf obANY.SchemaType = APIKeyPlatform.ODBCMSSQL Or obANY.SchemaType = APIKeyPlatform.OdbcAccess_ Then
+            ODBCCMDBUILDER.Dispose()
+            ODBCDA.Dispose()
+            oDBCCMD.Dispose()
          End If
       Catch ex As Exception
          ' Failures are recorded through SetError, never thrown.
