@@ -218,6 +218,7 @@ Public Class MainWin
         Dim y As Single = 1.0F
         Dim drawFormat As New System.Drawing.StringFormat()
         formGraphics.DrawString(drawText, drawFont, drawBrush, x, y, drawFormat)
+        drawFormat.Dispose()
         drawFont.Dispose()
         drawBrush.Dispose()
         formGraphics.Dispose()
@@ -482,6 +483,10 @@ Public Class MainWin
     End Sub
 
     Private Sub StartTheInterface()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf StartTheInterface))
+            Exit Sub
+        End If
         Try
             If KillTheClient() = False Then
                 ErrorBox("The EDAN Client Application ( " & ClientApplicationName & ".exe ) is running. Kill it in the task manager and try again.", "Error")
@@ -635,12 +640,12 @@ Public Class MainWin
                     Me.TopMost = True
                 Case 2
                     'TR
-                    Dim locn As New System.Drawing.Point(CInt(bounds.Width - Me.Width), bounds.X)
+                    Dim locn As New System.Drawing.Point(CInt(bounds.Width - Me.Width), bounds.Y)
                     Me.Location = locn
                     Me.TopMost = True
                 Case 3
                     'TC
-                    Dim locn As New System.Drawing.Point(CInt((bounds.Width / 2) - (Me.Width / 2)), bounds.X)
+                    Dim locn As New System.Drawing.Point(CInt((bounds.Width / 2) - (Me.Width / 2)), bounds.Y)
                     Me.Location = locn
                     Me.TopMost = True
                 Case 4
