@@ -125,4 +125,30 @@ Public Class MindRayServerTests
             IO.Directory.Delete(dir, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ProfileKeepsTheControllersErrorAndReloadsItsFile()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "mrprof" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Try
+            Dim writeConfig = Sub(sMsh10 As String, sItems As String)
+                                  IO.File.WriteAllText(IO.Path.Combine(dir, "MindRayConfig.xml"),
+                                      "<UltraPortCalviRex IPADDRESS=""127.0.0.1"" PORT=""4601"" LISTENERPORT=""62801"" INTERVAL=""10"" RAWOUTPUT=""False"" INTERIMFILES=""False"" INTERIMFOLDER="""">" &
+                                      "<API KEYFILE=""key.xml"" /><MSH10 MSHVALUES=""" & sMsh10 & """ /><MEASUREMENTS>" & sItems & "</MEASUREMENTS></UltraPortCalviRex>")
+                              End Sub
+            writeConfig("503,204", "<ITEM VALUE=""HR"" REQUIRED=""True"" />")
+            ' The folder holds the configuration but not the programs.
+            Dim p As New MindRayProfile(New TORDENEXMindRayController(dir))
+            Assert.True(p.HasError)
+            Assert.Contains("Server interface application not installed", p.LastError)
+            Assert.Equal(1, p.RequiredMeasurementCount)
+            writeConfig("503", "<ITEM VALUE=""HR"" REQUIRED=""False"" /><ITEM VALUE=""SpO2"" REQUIRED=""True"" />")
+            p.LoadData()
+            Assert.Equal({"HR", "SpO2"}, p.GetMeasurementsList().Select(Function(m) m.MeasurementName))
+            Assert.Equal({False, True}, p.GetMeasurementsList().Select(Function(m) m.IsRequired))
+            Assert.Equal({"503"}, p.MSH10Values)
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
 End Class
