@@ -116,6 +116,8 @@ Public Class MindRayClientTests
             Deliver(frm, "103", "PID|1||||Doe^Jane||19800101|F" & vbCr & "OBX|1|ST|2301^ID||12345")
             Assert.Equal("12345 - Doe, Jane Gender: F DOB: 19800101", frm.PatientLabel.Text)
             Deliver(frm, "503", "OBX|1|NM|1^HR||72")
+            Assert.Equal("Message Added (1 waiting)", frm.LabelMessageAdded.Text)
+            Assert.Single(frm.RTF1.Lines.Where(Function(l) l.Contains("Measurement Message Received")))
             CallMember(frm, "RouterTimer_Tick", frm, EventArgs.Empty)
             Assert.Equal(1, GetMember(frm, "TotalMessagesSent"))
             Assert.Equal(0, CType(GetMember(frm, "WaitingHL7Messages"), IList).Count)
