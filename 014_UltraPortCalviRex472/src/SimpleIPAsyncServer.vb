@@ -51,6 +51,11 @@ Class SimpleIPAsyncServer
             oMainSocket.BeginAccept(New AsyncCallback(AddressOf onIncomingConnection), oMainSocket)
             Start = True
         Catch ex As Exception
+            Try
+                oMainSocket.Close()
+            Catch
+            End Try
+            oMainSocket = Nothing
             Start = False
         End Try
 
@@ -84,11 +89,18 @@ Class SimpleIPAsyncServer
             End If
 
             ' Each callback re-arms the accept, including for rejected connections, so later
-            ' clients are still taken; an exception such as EndAccept on a closed socket skips
-            ' this and ends the accept loop.
+            ' clients are still taken; an exception skips this, and the Catch re-arms it unless
+            ' the server is closing.
             oSocket.BeginAccept(New AsyncCallback(AddressOf onIncomingConnection), oSocket)
         Catch ex As Exception
-
+            ' Keep accepting after a single failed connection unless the server is closing.
+            If m_Close = False Then
+                Try
+                    Dim oListenSocket As Socket = CType(ar.AsyncState, Socket)
+                    oListenSocket.BeginAccept(New AsyncCallback(AddressOf onIncomingConnection), oListenSocket)
+                Catch
+                End Try
+            End If
         End Try
     End Sub
 
