@@ -115,7 +115,9 @@ Friend Class SimpleIPSocketController
     ''' </summary>
     Public Function Add(tmp_Socket As SimpleIPSocket) As Boolean
         Try
-            m_SocketCol.Add(tmp_Socket.SocketID, tmp_Socket)
+            SyncLock MyLockObject
+                m_SocketCol.Add(tmp_Socket.SocketID, tmp_Socket)
+            End SyncLock
             AddHandler tmp_Socket.socketDisconnected, AddressOf SocketDisconnected
             AddHandler tmp_Socket.socketDataArrival, AddressOf SocketDataArrival
             AddHandler tmp_Socket.HL7MessageArrival, AddressOf HL7MessageArrival
@@ -201,7 +203,9 @@ Friend Class SimpleIPSocketController
         Close(SocketID)
         ' Removed before onSocketDisconnected is raised, so SocketExists returns False for this ID
         ' inside the host's handler.
-        m_SocketCol.Remove(SocketID)
+        SyncLock MyLockObject
+            m_SocketCol.Remove(SocketID)
+        End SyncLock
         RaiseEvent onSocketDisconnected(SocketID)
     End Sub
 
