@@ -124,8 +124,10 @@ Public Class SimpleSender
 
             With MySender
                 ' If the link is down, SendData opens it itself, so Connect need not be called
-                ' first. Unlike Connect, it does not copy PacketSize or ConnectionTimeout first.
+                ' first.
                 If .Connected = False Then
+                    .IP_PacketSize = PacketSize
+                    .ConnectionTimeOut = ConnectionTimeout
                     If IPAddress.Length = 0 Then
                         If .OpenConnection(PortNumber) = False Then
                             SetException(.LastError, "SendData()", 43003)
