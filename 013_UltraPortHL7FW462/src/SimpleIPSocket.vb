@@ -66,6 +66,7 @@ Class SimpleIPSocket
             m_tmpSocket.BeginSend(byteData, 0, byteData.Length, 0, AddressOf onSendComplete, MyState)
         Catch ex As System.Exception
             Dim strErr As String = ex.Message
+            Throw
         End Try
     End Sub
     Public Function Close() As Boolean
@@ -75,6 +76,7 @@ Class SimpleIPSocket
             m_tmpSocket.Close()
             Return True
         Catch ex As System.Exception
+            m_tmpSocket.Close()
             Return False
         End Try
     End Function
