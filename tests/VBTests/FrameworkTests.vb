@@ -341,4 +341,56 @@ Public Class FrameworkTests
         Assert.False(Ctl.LicenseIsValid)
         Assert.False(Ctl.IAgreeToTheEULA)
     End Sub
+
+    <Fact>
+    Public Sub RouterReadsAnAckWhoseEndMarkerArrivesInTwoPieces()
+        Dim oServer As New TcpListener(IPAddress.Loopback, 0)
+        oServer.Start()
+        Dim nPort As Integer = CType(oServer.LocalEndpoint, IPEndPoint).Port
+        Dim oPeer As Tasks.Task = Tasks.Task.Run(
+            Sub()
+                Using c As TcpClient = oServer.AcceptTcpClient()
+                    Dim s As NetworkStream = c.GetStream
+                    Dim strIn As String = ""
+                    Do Until strIn.Contains(Ctl.EOM)
+                        strIn &= ReadSome(s)
+                    Loop
+                    Dim b() As Byte = Text.Encoding.Default.GetBytes(Ctl.BOM & "MSH|^~\&|RECAPP|RECFAC|SENDAPP|SENDFAC|20240131120001||ACK|ACK00001|P|2.3" & vbCr & "MSA|AA|MSG00001" & vbCr & Ctl.EOM)
+                    s.Write(b, 0, b.Length - 1)
+                    Thread.Sleep(200)
+                    s.Write(b, b.Length - 1, 1)
+                    Thread.Sleep(500)
+                End Using
+            End Sub)
+        Try
+            Dim oRouter As HL7Router = Ctl.NewHL7Router
+            Dim m As HL7Message = Ctl.NewHL7Message
+            m.LoadHL7MessageString(SampleMessage)
+            m.SendToIPAddress = "127.0.0.1"
+            m.SendToPortNumber = nPort
+            Assert.True(oRouter.SendHL7Message(m), oRouter.LastError)
+            Assert.True(m.AcknowledgementWasReceived)
+            Assert.Equal("AA", m.AcknowledgementReceivedType)
+            Assert.True(oPeer.Wait(5000))
+        Finally
+            oServer.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionTestToAClosedAddressSaysWhy()
+        Dim oRouter As HL7Router = Ctl.NewHL7Router
+        Assert.False(oRouter.TestConnection("127.0.0.1", FreePort()))
+        Assert.NotEqual("", oRouter.LastError)
+    End Sub
+
+    <Fact>
+    Public Sub OneSegmentMessageWithoutMessageTypeIsAcknowledged()
+        Dim lm As New ListenerMessage()
+        lm.ThisHL7Message = Ctl.BOM & "MSH|^~\&|SENDAPP|SENDFAC|RECAPP|RECFAC|20240131120000|||MSG00009|P|2.3" & Ctl.EOM
+        Assert.True(lm.PopulateAcknowledgment())
+        lm.BuildThisAcknowledgement()
+        Dim oAck As New ListenerHL7Message(Ctl, lm)
+        Assert.Equal("MSG00009", oAck.HL7Acknowledgement.GetSegment("MSA").Field(2).Value)
+    End Sub
 End Class
