@@ -304,6 +304,7 @@ namespace UltraPortMySQLOdbcObjects
             // OpenTheFile then clears the handler and keeps that error.
             if (MyMessageMap.Count == 0)
             {
+                if (FAError == EHFA_ErrorType.EHFA_SystemError) { return MyMessageMap; }
                 this.SetException("File contains no HL7 messages.", "FindMarkers()", 9001231);
                 FAError = EHFA_ErrorType.EHFA_FileHasNoMessages;
                 return MyMessageMap;
