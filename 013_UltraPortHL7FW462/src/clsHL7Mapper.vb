@@ -116,8 +116,8 @@ Partial Friend Class clsHL7Mapper
 
             With myFileHandler
                 If Not .OpenTheFile Then
-                    SetException(.LastException.ExceptionMessage, .LastException.ExceptionMethod, .LastException.ExceptionNumber)
                     enError = .enError
+                    SetException(.LastException.ExceptionMessage, .LastException.ExceptionMethod, .LastException.ExceptionNumber)
                     Return 0
                 End If
                 ' Files shorter than 20 bytes are rejected as holding no messages.
