@@ -42,6 +42,56 @@ Public Class FrameworkTests
     End Function
 
     <Fact>
+    Public Sub FileAnalysisKeepsTheFirstMessagesAndNamesAMissingFile()
+        Dim strFile As String = Path.Combine(NewFolder(), "batch")
+        File.WriteAllText(strFile, SampleMessage & SampleMessage.Replace("DOE^JOHN", "ROE^RICHARD") & SampleMessage.Replace("MSG00001", "MSG00003"))
+        Dim oAnalyzer As HL7FileAnalyzer = Ctl.NewHL7FileAnalyzer
+        oAnalyzer.MaximumNumberOfMessagesToLoad = 2
+        Assert.Equal(HL7FileAnalyzer.EHFA_ErrorType.EHFA_NoError, oAnalyzer.AnalyzeHL7File(strFile))
+        Assert.False(oAnalyzer.IsBusy)
+        Assert.Equal("", oAnalyzer.SourceFileExtension)
+        Assert.Equal(2, oAnalyzer.FileMessageCount)
+        Assert.Contains("ROE^RICHARD", oAnalyzer.GetHL7MessageString(2))
+        Assert.Equal(HL7FileAnalyzer.EHFA_ErrorType.EHFA_FileAccessError, oAnalyzer.AnalyzeHL7File(strFile & "-missing"))
+    End Sub
+
+    <Fact>
+    Public Sub SegmentEditsAddNothingAndRefusedOnesChangeNothing()
+        Dim m As HL7Message = Ctl.NewHL7Message
+        Assert.True(m.LoadHL7MessageString(SampleMessage))
+        m.MSH_HL7Version = "2.5"
+        Assert.Equal(12, m.GetSegment("MSH").FieldCount)
+        Assert.Equal("2.5", m.MSH_HL7Version)
+        Dim pid As HL7Segment = m.GetSegment("PID")
+        pid.SegmentName = "P-D"
+        Assert.Equal("PID", pid.SegmentName)
+        pid.Field(5).RemoveInstance(1)
+        Assert.Equal("DOE^JOHN", pid.Field(5).Value)
+    End Sub
+
+    <Fact>
+    Public Sub FileMaintenanceStoppedBeforeItsRunDeletesNothingUntilStartedAgain()
+        Dim strFolder As String = NewFolder()
+        Dim strOld As String = Path.Combine(strFolder, "old.log")
+        File.WriteAllText(strOld, "x")
+        File.SetLastWriteTime(strOld, Now.AddHours(-5))
+        Dim fm As UPFileMaintenance = Ctl.NewFileMaintenanceObject
+        ' Behind the licence check: the object as a valid licence leaves it.
+        fm.MyHL7Controller = Ctl
+        fm.MinimumFileAgeInHours = 2
+        Assert.True(fm.AddFolderAndFileExtension(strFolder, "log"), fm.LastError)
+        Dim oDone As New ManualResetEvent(False)
+        AddHandler fm.MaintenanceCompleted, Sub(f As String, n As Integer, ByRef c As Boolean) oDone.Set()
+        Assert.True(fm.StartMaintenance())
+        Assert.True(fm.StopMaintenance())
+        Assert.False(oDone.WaitOne(2500))
+        Assert.True(File.Exists(strOld))
+        Assert.True(fm.StartMaintenance())
+        Assert.True(oDone.WaitOne(10000))
+        Assert.False(File.Exists(strOld))
+    End Sub
+
+    <Fact>
     Public Sub ParseChangeAndWriteBack()
         Dim m As HL7Message = Ctl.NewHL7Message
         Assert.True(m.LoadHL7MessageString(SampleMessage))
