@@ -43,7 +43,7 @@ Class SimpleIPSocket
     ''' data arrives before anyone hears it.
     ''' </summary>
     Friend Sub BeginReceiving()
-        Dim MyState As New StateObject(CInt(oParent.IP_PacketSize))
+        Dim MyState As New StateObject(oParent.IP_PacketSize)
         MyState.WorkSocket = m_tmpSocket
         m_tmpSocket.BeginReceive(MyState.Buffer, 0, MyState.BufferSize, 0, AddressOf onDataArrival, MyState)
     End Sub
@@ -198,7 +198,7 @@ Class SimpleIPSocket
         RaiseEvent socketConnected("null")
         'Start listening for data
         Dim tmpSocket As Socket = m_tmpSocket
-        Dim MyState As New StateObject(CInt(oParent.IP_PacketSize))
+        Dim MyState As New StateObject(oParent.IP_PacketSize)
         MyState.WorkSocket = tmpSocket
         tmpSocket.BeginReceive(MyState.Buffer, 0, MyState.BufferSize, 0, AddressOf onDataArrival, MyState)
     End Sub

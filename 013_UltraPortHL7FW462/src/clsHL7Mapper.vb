@@ -213,7 +213,7 @@ Partial Friend Class clsHL7Mapper
         Try
             ' For example, position 2048 of size 8192 gives 25. A zero size yields NaN or
             ' Infinity, which fails the Integer conversion, so 0 is returned.
-            Return CType(CDbl((nFunc1 / nFunc2) * 100), Integer)
+            Return CType((nFunc1 / nFunc2) * 100, Integer)
         Catch
             Return 0
         End Try
