@@ -106,7 +106,6 @@ Friend Class CymeTiaSocket
             state.WorkSocket = m_tmpSocket
             m_tmpSocket.BeginSend(bytDataToSend, 0, bytDataToSend.Length, SocketFlags.None, New AsyncCallback(AddressOf onSendComplete), state)
         Catch ex As Exception
-            Dim strError As String = ex.Message
             Throw
         End Try
 

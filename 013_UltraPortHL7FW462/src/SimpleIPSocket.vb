@@ -65,7 +65,6 @@ Class SimpleIPSocket
             MyState.WorkSocket = m_tmpSocket
             m_tmpSocket.BeginSend(byteData, 0, byteData.Length, 0, AddressOf onSendComplete, MyState)
         Catch ex As System.Exception
-            Dim strErr As String = ex.Message
             Throw
         End Try
     End Sub
