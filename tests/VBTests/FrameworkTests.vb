@@ -5,8 +5,7 @@ Imports System.Threading
 Imports UltraPortHL7FW462
 Imports Xunit
 
-' The HL7 framework (013 with 014's three newer files), one test per job, then the
-' error paths those jobs rest on.
+' The HL7 framework (013 with 014's three newer files).
 Public Class FrameworkTests
     Private Const SampleMessage As String = "MSH|^~\&|SENDAPP|SENDFAC|RECAPP|RECFAC|20240131120000||ORU^R01|MSG00001|P|2.3" & vbCr &
         "PID|1||12345||DOE^JOHN||19800101|M" & vbCr & "OBX|1|NM|HR||72.5|bpm|||||F|||20240131115500" & vbCr
