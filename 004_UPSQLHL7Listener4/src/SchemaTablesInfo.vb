@@ -417,13 +417,13 @@ Friend Class SchemaTablesInfo
                         ' SQL Server reports -1 for (MAX) types. That is mapped to Int32.MaxValue
                         ' so size checks treat the column as unbounded.
                         If (oColumn.lngDefinedSize < 0) Then
-                            oColumn.lngDefinedSize = 2147483647 'huge positive integer
+                            oColumn.lngDefinedSize = MAXLONG 'huge positive integer
                         End If
 
                     ' These types get no size limit, which is recorded as Int32.MaxValue.
                     Case "TEXT", "IMAGE", "BINARY" 'image likely not used, but conversion requires some handling
                         oColumn.BaseDataType = ModDatabase.DBBaseDataTypeEnum.BDT_BlobText
-                        oColumn.lngDefinedSize = 2147483647 'huge positive integer
+                        oColumn.lngDefinedSize = MAXLONG 'huge positive integer
 
                     ' Numeric and date columns get a fixed size of 50 rather than one read from
                     ' the catalog.
@@ -448,7 +448,7 @@ Friend Class SchemaTablesInfo
                                 If IsDBNull(dtSchema.Rows(i).Item("DATETIME_PRECISION")) Then
                                     'Default is to consider the type character
                                     oColumn.BaseDataType = ModDatabase.DBBaseDataTypeEnum.BDT_String
-                                    oColumn.lngDefinedSize = 2147483647 'huge positive integer
+                                    oColumn.lngDefinedSize = MAXLONG 'huge positive integer
                                 Else
                                     oColumn.BaseDataType = ModDatabase.DBBaseDataTypeEnum.BDT_Date
                                     oColumn.lngDefinedSize = 50
@@ -464,7 +464,7 @@ Friend Class SchemaTablesInfo
                             oColumn.lngDefinedSize = _
                                 CLng(dtSchema.Rows(i).Item("CHARACTER_MAXIMUM_LENGTH"))
                             If (oColumn.lngDefinedSize < 0) Then
-                                oColumn.lngDefinedSize = 2147483647 'huge positive integer
+                                oColumn.lngDefinedSize = MAXLONG 'huge positive integer
                             End If
 
                         End If
