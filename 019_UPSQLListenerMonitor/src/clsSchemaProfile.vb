@@ -165,7 +165,7 @@ Friend Class clsSchemaProfile
 
     Friend ReadOnly Property IsValidDatabaseConnn() As Boolean
         Get
-            If SchemaType = -1 Then Return False
+            If SchemaType = APIKeyPlatform.Unknown Then Return False
             Return True
         End Get
     End Property
@@ -192,7 +192,7 @@ Friend Class clsSchemaProfile
             ' ProfileXML.
             If Len(strIDNumber) = 0 Then
                 Item("SCHEMATYPE") = "-1"
-                Return -1
+                Return APIKeyPlatform.Unknown
             End If
 
             Select Case CInt(strIDNumber)
@@ -208,7 +208,7 @@ Friend Class clsSchemaProfile
                 Case APIKeyPlatform.enMicrosoftSQL
                     Return APIKeyPlatform.enMicrosoftSQL
 
-                Case Else : Return -1
+                Case Else : Return APIKeyPlatform.Unknown
             End Select
 
 
