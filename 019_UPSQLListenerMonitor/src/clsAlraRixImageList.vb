@@ -128,7 +128,7 @@ Public Class clsAlraRixImageList
             Try
                 Return enIndex
             Catch ex As Exception
-                Return 24
+                Return HTImageListIndexes.IMAGELIST_UTILITYDOC
             End Try
         End Get
         Set(ByVal value As Integer)
