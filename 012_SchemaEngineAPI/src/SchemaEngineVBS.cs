@@ -131,7 +131,7 @@ namespace SchemaEngineAPI
                     return true;
                 }
                 string ExePath = "";
-                ExePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location.ToString());
+                ExePath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
                 if (ExePath.Contains("\\"))
                 {
                     MyUsefulStrings.folderSeparator = "\\";
@@ -493,7 +493,7 @@ namespace SchemaEngineAPI
             }
             catch
             {
-                return (char)'\0';
+                return '\0';
             }
         }
 
