@@ -20,9 +20,9 @@ namespace UltraPortMySQLOdbcObjects
 		public static string Numerals = "0123456789";
 
          /// <summary>
-         /// Set only by SetFoo, so IsInitialized is false until SetFoo has run.
+         /// Set only by MarkInitialized, so IsInitialized is false until MarkInitialized has run.
          /// </summary>
-         private static string foo;
+         private static string initializedMarker;
 
         /// <summary>
         /// Nothing in this class assigns these fields, so they stay null until set elsewhere.
@@ -34,12 +34,12 @@ namespace UltraPortMySQLOdbcObjects
 
         public static bool IsInitialized
         {
-            get{ if(string.IsNullOrEmpty(foo))return false;return true;}
+            get{ if(string.IsNullOrEmpty(initializedMarker))return false;return true;}
         }
 
-        internal static void SetFoo()
+        internal static void MarkInitialized()
         {
-            foo = "A";
+            initializedMarker = "A";
         }
 
         public static string ApplicationPath;

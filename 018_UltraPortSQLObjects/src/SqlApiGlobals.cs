@@ -137,16 +137,16 @@ namespace UltraPortSQLObjects
 
     internal static class UsefulStrings
     {
-        private static string foo;
+        private static string initializedMarker;
 
         /// <summary>
-        /// IsInitialized becomes true only after SetFoo stores a non-empty value.
+        /// IsInitialized becomes true only after MarkInitialized stores a non-empty value.
         /// </summary>
         public static bool IsInitialized
         {
             get
             {
-                if (string.IsNullOrEmpty(UsefulStrings.foo) == true)
+                if (string.IsNullOrEmpty(UsefulStrings.initializedMarker) == true)
                 {
                     return false;
                 }
@@ -154,9 +154,9 @@ namespace UltraPortSQLObjects
             }
         }
 
-        internal static void SetFoo()
+        internal static void MarkInitialized()
         {
-            UsefulStrings.foo = "A";
+            UsefulStrings.initializedMarker = "A";
         }
 
         public static string DTFormatMilliseconds

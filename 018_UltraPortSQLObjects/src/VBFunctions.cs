@@ -161,7 +161,7 @@ namespace UltraPortSQLObjects
                 UsefulStrings.vbLf = oSB.ToString();
 
                 UsefulStrings.vbCrLf = UsefulStrings.vbCr + UsefulStrings.vbLf;
-                UsefulStrings.SetFoo();
+                UsefulStrings.MarkInitialized();
                 return true;
             }
             catch
