@@ -556,7 +556,7 @@ namespace UltraPortMySQLOdbcObjects
                     if (didFlag) { OperationIsRunning = false; }
                     return oRetVal;
                 }
-                oRetVal = InternalTrain1MessageY(myTrainer);
+                oRetVal = InternalTrainOnePass(myTrainer);
                 if (IsError) { OperationEnded = DateTime.Now; if (didFlag) { OperationIsRunning = false; } return oRetVal; }
                 FireTrainingEndedEvent(index, Count(), 1, oRetVal);
                 if (IsError) { oRetVal.LastException.SetException(LastException); OperationEnded = DateTime.Now; if (didFlag) { OperationIsRunning = false; } return oRetVal; }
@@ -584,7 +584,7 @@ namespace UltraPortMySQLOdbcObjects
                 }
                 myTrainer.RawHL7Message = sMessage;
                 myTrainer.PassNumber = passNum;
-                oRetVal = InternalTrain1MessageY(myTrainer, autoFix);
+                oRetVal = InternalTrainOnePass(myTrainer, autoFix);
                  totalSuggestions += oRetVal.TotalSQLSuggestions;
                 totalFixed += oRetVal.TotalSuggestionsFixed;
                 if (oRetVal.IsError)
@@ -634,7 +634,7 @@ namespace UltraPortMySQLOdbcObjects
             }
             return null;
         }
-        private SchemaTrainingResults InternalTrain1MessageY(SchemaTrainer o, bool autoFix = false)
+        private SchemaTrainingResults InternalTrainOnePass(SchemaTrainer o, bool autoFix = false)
         {
             ClearErrors();
             var oRetVal = o.TrainSchema();

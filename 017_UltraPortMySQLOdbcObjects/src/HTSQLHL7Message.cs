@@ -705,7 +705,7 @@ namespace UltraPortMySQLOdbcObjects
             {
                 this.oTrainer.PassNumber = 1;
                 this.oTrainer.RawHL7Message = sMessage;
-                rr = InternalTrain1MessageY(oTrainer, autoFix);
+                rr = InternalTrainOnePass(oTrainer, autoFix);
                 this.OperationEnded = DateTime.Now;
                 return rr;
             }
@@ -732,7 +732,7 @@ namespace UltraPortMySQLOdbcObjects
                     this.OperationEnded = DateTime.Now;
                     return rr;
                 }
-                rr = InternalTrain1MessageY(oTrainer, true);
+                rr = InternalTrainOnePass(oTrainer, true);
                 iTotSuggest += rr.TotalSQLSuggestions;
                 iTotFixed += rr.TotalSuggestionsFixed;
                 if (rr.IsError)
@@ -788,7 +788,7 @@ namespace UltraPortMySQLOdbcObjects
         /// Runs one training pass and, when autoFix is set and there are issues, applies every
         /// suggestion on the trainer's connection.
         /// </summary>
-        private SchemaTrainingResults InternalTrain1MessageY(SchemaTrainer o, bool autoFix = false)
+        private SchemaTrainingResults InternalTrainOnePass(SchemaTrainer o, bool autoFix = false)
         {
             this.ClearErrors();
             SchemaTrainingResults rr = o.TrainSchema();
