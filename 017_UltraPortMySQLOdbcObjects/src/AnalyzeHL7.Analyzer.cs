@@ -283,9 +283,9 @@ namespace UltraPortMySQLOdbcObjects
                             var hl7Message = new HTSQLHL7Message(this, MyEncoder);
                             if (!hl7Message.LoadHL7MessageString(currentString.ToString()))
                             {
-                                string sDoo = "Error on message #" + (Count() + 1).ToString() + ": " + hl7Message.LastException.ExceptionMessage;
+                                string sErrMsg = "Error on message #" + (Count() + 1).ToString() + ": " + hl7Message.LastException.ExceptionMessage;
                                 Clear();
-                                LastException.SetException(sDoo, "Analyzer()", 309021);
+                                LastException.SetException(sErrMsg, "Analyzer()", 309021);
                                 return false;
                             }
                             else
@@ -306,9 +306,9 @@ namespace UltraPortMySQLOdbcObjects
                 var hl7Message = new HTSQLHL7Message(this, MyEncoder);
                 if (!hl7Message.LoadHL7MessageString(currentString.ToString()))
                 {
-                    string sDoo = "Error on message #" + (Count() + 1).ToString() + ": " + hl7Message.LastException.ExceptionMessage;
+                    string sErrMsg = "Error on message #" + (Count() + 1).ToString() + ": " + hl7Message.LastException.ExceptionMessage;
                     Clear();
-                    LastException.SetException(sDoo, "Analyzer()", 309021);
+                    LastException.SetException(sErrMsg, "Analyzer()", 309021);
                     return false;
                 }
                 else

@@ -288,11 +288,11 @@ namespace UltraPortMySQLOdbcObjects
             }
             // Side effect: when there is no later same-name segment, NextSegment sets an error.
             // ClearErrors below resets it on the normal path.
-            var natsdt = NextSegment(startingSegment, startingSegment.SegmentName);
+            var nextSameNameSegment = NextSegment(startingSegment, startingSegment.SegmentName);
             string rf = "SegmentIDX > " + startingSegment.SegmentIndex.ToString();
-            if (natsdt != null)
+            if (nextSameNameSegment != null)
             {
-                rf += " AND SegmentIDX < " + natsdt.SegmentIndex.ToString();
+                rf += " AND SegmentIDX < " + nextSameNameSegment.SegmentIndex.ToString();
             }
             // This name is compared as given, without upper-casing, unlike SegmentExists and
             // GetSegments.
