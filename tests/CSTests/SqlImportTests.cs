@@ -6,10 +6,10 @@ using System.Linq;
 using System.Reflection;
 using MySql.Data.MySqlClient;
 using Xunit;
-using My1 = UltraPortMySQLObjects;
-using My2 = UltraPortMySQLOdbcObjects;
-using MS1 = UltraPortSQLObjects;
-using MS2 = UltraPortMSSQLOdbcObjects;
+using MySqlNative = UltraPortMySQLObjects;
+using MySqlOdbc = UltraPortMySQLOdbcObjects;
+using SqlServerNative = UltraPortSQLObjects;
+using SqlServerOdbc = UltraPortMSSQLOdbcObjects;
 
 namespace CSTests
 {
@@ -43,12 +43,12 @@ namespace CSTests
             ("MessageManifestTableName", prefix + "_MessageManifest"), ("HL7DataTableName", prefix + "_HL7Data"),
             ("MessageErrorsTableName", prefix + "_MessageErrors"));
 
-        internal static My1.SQLSchemaAPIKey MySqlKey(string prefix) => Set(BehindTheCheck(new My1.SQLSchemaAPIKey("<SQLAPI/>"), 1, prefix),
+        internal static MySqlNative.SQLSchemaAPIKey MySqlKey(string prefix) => Set(BehindTheCheck(new MySqlNative.SQLSchemaAPIKey("<SQLAPI/>"), 1, prefix),
             ("ServerName", Env("UPTEST_DB_HOST")), ("DatabaseName", Env("UPTEST_DB_NAME")), ("SQLUserID", Env("UPTEST_DB_USER")),
             ("SQLPassword", Env("UPTEST_DB_PASSWORD")), ("SpecifyPortNumber", true), ("PortNumber", int.Parse(Env("UPTEST_DB_PORT"))),
             ("UseTrustedConnection", false));
 
-        internal static My2.SQLSchemaAPIKey OdbcKey(string prefix) => Set(BehindTheCheck(new My2.SQLSchemaAPIKey("<SQLAPI/>"), 2, prefix),
+        internal static MySqlOdbc.SQLSchemaAPIKey OdbcKey(string prefix) => Set(BehindTheCheck(new MySqlOdbc.SQLSchemaAPIKey("<SQLAPI/>"), 2, prefix),
             ("DSN", Env("UPTEST_ODBC_DSN")), ("Catalog", Env("UPTEST_DB_NAME")),
             ("UseODBCLogin", true), ("ODBCLogin", Env("UPTEST_DB_USER")), ("ODBCPassword", Env("UPTEST_DB_PASSWORD")));
 
@@ -94,7 +94,7 @@ namespace CSTests
                 using (var r = new MySqlCommand("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME LIKE @p", c) { Parameters = { new MySqlParameter("@p", prefix + "\\_%") } }.ExecuteReader())
                     while (r.Read()) drop.Add(r.GetString(0));
                 foreach (var t in drop) new MySqlCommand("DROP TABLE " + t, c).ExecuteNonQuery();
-                string script = File.ReadAllText(Path.Combine(Path.GetDirectoryName(new Uri(typeof(My2.SQLSchemaAPIKey).Assembly.CodeBase).LocalPath), "UltraPortMySQLSchema.sql"));
+                string script = File.ReadAllText(Path.Combine(Path.GetDirectoryName(new Uri(typeof(MySqlOdbc.SQLSchemaAPIKey).Assembly.CodeBase).LocalPath), "UltraPortMySQLSchema.sql"));
                 new MySqlCommand(script.Replace("HL7_", prefix + "_"), c).ExecuteNonQuery();
                 new MySqlCommand($"INSERT INTO {prefix}_SchemaMaster (APIKey, APIKeyModified, VendorDefinition) VALUES ('', NOW(), @v)", c) { Parameters = { new MySqlParameter("@v", VendorXml()) } }.ExecuteNonQuery();
             }
@@ -105,15 +105,15 @@ namespace CSTests
         {
             string file = Path.Combine(Path.GetTempPath(), "sqlapi-malformed.xml");
             File.WriteAllText(file, "<SQLAPI ID=\"X\" CREATED=\"not a date\" KEY=\"\"/>");
-            var fromFile = new My2.SQLSchemaAPIKey(file);
+            var fromFile = new MySqlOdbc.SQLSchemaAPIKey(file);
             Assert.False(fromFile.IsRunnable);
             Assert.Equal("Invalid API Key", fromFile.LastError);
-            var absent = new My1.SQLSchemaAPIKey(Path.Combine(Path.GetTempPath(), "no-such-key.xml"));
+            var absent = new MySqlNative.SQLSchemaAPIKey(Path.Combine(Path.GetTempPath(), "no-such-key.xml"));
             Assert.False(absent.IsRunnable);
             Assert.Contains("IsRunnable: NO!", absent.Report());
             Assert.Contains("Database Connection: Verified", MySqlKey("T16").Report());
-            Assert.False(new MS1.SQLSchemaAPIKey("<SQLAPI").IsRunnable);
-            Assert.False(new MS2.SQLSchemaAPIKey("").IsRunnable);
+            Assert.False(new SqlServerNative.SQLSchemaAPIKey("<SQLAPI").IsRunnable);
+            Assert.False(new SqlServerOdbc.SQLSchemaAPIKey("").IsRunnable);
             var expired = Set(MySqlKey("T16"), ("CreatedOn", DateTime.Now.AddDays(-61)));
             Assert.False(expired.IsRunnable);
             Assert.StartsWith("This API Key expired on", expired.LastError);
@@ -123,7 +123,7 @@ namespace CSTests
         }
 
         // SQL Server does not run here: port 1 of this machine is closed.
-        static MS1.SQLSchemaAPIKey SqlServerKey() => Set(BehindTheCheck(new MS1.SQLSchemaAPIKey("<SQLAPI/>"), 0, "T18"),
+        static SqlServerNative.SQLSchemaAPIKey SqlServerKey() => Set(BehindTheCheck(new SqlServerNative.SQLSchemaAPIKey("<SQLAPI/>"), 0, "T18"),
             ("ServerName", Env("UPTEST_DB_HOST") + ",1"), ("DatabaseName", "uptest"), ("SQLUserID", "sa"), ("SQLPassword", "x"), ("ConnectionTimeout", 5));
 
         static object New(Type t, params object[] args) => Activator.CreateInstance(t, Any, null, args, null);
@@ -136,7 +136,7 @@ namespace CSTests
             Assert.NotEqual("", c1.LastError);
             Assert.False(Set(c1, ("SQLPassword", "")).VerifyConnection());
             Assert.Contains("Password is missing", c1.LastError);
-            var ms2 = Set(BehindTheCheck(new MS2.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
+            var ms2 = Set(BehindTheCheck(new SqlServerOdbc.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
             var c2 = ms2.NewSchemaConnector();
             Assert.False(c2.VerifyConnection());
             Assert.NotEqual("", c2.LastError);
@@ -146,9 +146,9 @@ namespace CSTests
         public void SqlServerTrainingSuggestsTSql()
         {
             var key = SqlServerKey();
-            var trainer = New(typeof(MS1.SQLSchemaAPIKey).Assembly.GetType("UltraPortSQLObjects.SchemaTrainer"), key, Adt, key.NewEncoder());
+            var trainer = New(typeof(SqlServerNative.SQLSchemaAPIKey).Assembly.GetType("UltraPortSQLObjects.SchemaTrainer"), key, Adt, key.NewEncoder());
             ((SortedList<string, string>)trainer.GetType().GetField("MissingSegmentTables", Any).GetValue(trainer)).Add("ZZZ", "ZZZ");
-            var results = (MS1.SchemaTrainingResults)New(typeof(MS1.SchemaTrainingResults), trainer, false);
+            var results = (SqlServerNative.SchemaTrainingResults)New(typeof(SqlServerNative.SchemaTrainingResults), trainer, false);
             Assert.StartsWith("CREATE TABLE T18_Segment_ZZZ_A (", results.AddSegmentSuggestions[0]);
             Assert.Contains("ZZZ_F40_C0 Varchar(max) NULL", results.AddSegmentSuggestions[0]);
             Assert.Contains(results.AddSegmentSuggestions, s => s.Contains("T18_Segment_ZZZ_B"));
@@ -157,15 +157,15 @@ namespace CSTests
         [Fact]
         public void SqlServerOdbcTrainingSuggestsTSql()
         {
-            var key = Set(BehindTheCheck(new MS2.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
-            var asm = typeof(MS2.SQLSchemaAPIKey).Assembly;
+            var key = Set(BehindTheCheck(new SqlServerOdbc.SQLSchemaAPIKey("<SQLAPI/>"), 3, "T15"), ("DSN", "NoSuchDsn"));
+            var asm = typeof(SqlServerOdbc.SQLSchemaAPIKey).Assembly;
             var trainer = New(asm.GetType("UltraPortMSSQLOdbcObjects.SchemaTrainer"), key, Adt, key.NewEncoder());
             ((SortedList<string, string>)trainer.GetType().GetField("MissingSegmentTables", Any).GetValue(trainer)).Add("ZZZ", "ZZZ");
             var table = New(asm.GetType("UltraPortMSSQLOdbcObjects.UPSTable"), null, "T15_Segment_PID_A");
             var column = Set(New(asm.GetType("UltraPortMSSQLOdbcObjects.SchemaTrainerColumn"), key, table, "PID_F9_C0"),
                 ("Exists", true), ("Value", new string('x', 600)), ("SuggestedSize", 610L));
             ((System.Collections.IDictionary)trainer.GetType().GetField("MessageDataColumns", Any).GetValue(trainer)).Add("C", column);
-            var results = (MS2.SchemaTrainingResults)New(typeof(MS2.SchemaTrainingResults), trainer, false);
+            var results = (SqlServerOdbc.SchemaTrainingResults)New(typeof(SqlServerOdbc.SchemaTrainingResults), trainer, false);
             Assert.Contains("ZZZ_F40_C0 Varchar(max) NULL", results.AddSegmentSuggestions[0]);
             Assert.Contains("ALTER TABLE T15_Segment_PID_A ALTER COLUMN PID_F9_C0 Varchar(MAX) NULL;", results.AlterColumnSuggestions[0]);
         }
@@ -175,7 +175,7 @@ namespace CSTests
         {
             var key = SqlServerKey();
             key.GetType().GetMethod("LoadMyVendorDef", Any).Invoke(key, new object[] { VendorXml() });
-            var reports = new MS1.HTMLHL7Reports(key);
+            var reports = new SqlServerNative.HTMLHL7Reports(key);
             string segments = reports.CreateAllSegmentsReport();
             Assert.Contains("2 Defined Segments", segments);
             Assert.Contains("PID", segments);
@@ -239,11 +239,11 @@ namespace CSTests
             var date = MySqlKey("T16").HL7Date("20240105083000");
             Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), date.DateValue);
             Assert.StartsWith("20240105083000", date.HL7Value());
-            Assert.False(new My2.HL7DateConverter().ConvertHL7DateString("2024-13-45"));
-            Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), new My2.HL7DateConverter("20240105083000+0100").DateValue);
+            Assert.False(new MySqlOdbc.HL7DateConverter().ConvertHL7DateString("2024-13-45"));
+            Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), new MySqlOdbc.HL7DateConverter("20240105083000+0100").DateValue);
             var pid = MySqlKey("T16").NewHL7Message(Adt.Replace("12345^^^MRN", "12345&A&B^^^MRN")).GetSegment(2);
             Assert.Equal(("12345", "A"), (pid.Field(3).GetComponentValue(1), pid.Field(3).GetComponentValue(1, 1, 2)));
-            var encoder = new My2.HL7MessageEncoder();
+            var encoder = new MySqlOdbc.HL7MessageEncoder();
             Assert.True(encoder.IsANSI());
             Assert.True(encoder.SetEncodingCharacters("^~\\&"));
             encoder.FieldDelimiter = "^";
@@ -260,7 +260,7 @@ namespace CSTests
             Assert.Equal("one", conn.OpenSQLDataTable("SELECT name FROM t16_probe", "probe").Rows[0]["name"]);
             Assert.Single(conn.OpenSQLQuery("SELECT * FROM t16_probe", "probe").Tables["probe"].Rows);
             Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t16_probe", "probe", true).Rows);
-            var two = conn.OpenSQLQueries(new List<My1.HSQLQueryItem> { new My1.HSQLQueryItem("SELECT id FROM t16_probe;", "ids"), new My1.HSQLQueryItem("SELECT name FROM t16_probe;", "names") }, true);
+            var two = conn.OpenSQLQueries(new List<MySqlNative.HSQLQueryItem> { new MySqlNative.HSQLQueryItem("SELECT id FROM t16_probe;", "ids"), new MySqlNative.HSQLQueryItem("SELECT name FROM t16_probe;", "names") }, true);
             Assert.Equal(new[] { "ids", "names" }, two.Tables.Cast<DataTable>().Select(t => t.TableName));
             Assert.Equal(("one", 20), ((string)two.Tables["names"].Rows[0]["name"], two.Tables["names"].Columns["name"].MaxLength));
             Assert.False(conn.RunTransaction(new List<string> { "INSERT INTO t16_probe VALUES (2, 'two')", "KILL CONNECTION_ID()" }));
@@ -281,7 +281,7 @@ namespace CSTests
             Assert.Equal("one", conn.OpenSQLDataTable("SELECT name FROM t17_probe", "probe").Rows[0]["name"]);
             Assert.Single(conn.OpenSQLQuery("SELECT * FROM t17_probe", "probe").Tables["probe"].Rows);
             Assert.Single(conn.OpenSQLDataTable("SELECT * FROM t17_probe", "probe", true).Rows);
-            var one = conn.OpenSQLQueries(new List<My2.HSQLQueryItem> { new My2.HSQLQueryItem("SELECT name FROM t17_probe", "names") }, true);
+            var one = conn.OpenSQLQueries(new List<MySqlOdbc.HSQLQueryItem> { new MySqlOdbc.HSQLQueryItem("SELECT name FROM t17_probe", "names") }, true);
             Assert.Equal(new[] { "names" }, one.Tables.Cast<DataTable>().Select(t => t.TableName));
             Assert.Equal("one", one.Tables["names"].Rows[0]["name"]);
             Assert.False(conn.RunTransaction(new List<string> { "INSERT INTO t17_probe VALUES (2, 'two')", "KILL CONNECTION_ID()" }));
@@ -331,7 +331,7 @@ namespace CSTests
             var suggested = key.NewHL7Message(twoPids).TrainMessage(false);
             Assert.Contains(suggested.AlterColumnSuggestions, s => s.Contains("MODIFY COLUMN PID_F5_C1 Varchar(45)"));
             Assert.Contains(suggested.AddColumnSuggestions, s => s.Contains("ADD PID_F6_C1 Varchar(45)"));
-            var log = My1.SQL_IMPORTAPIWARNINGLEVEL.SQL_IMPORT_WARNINGLEVEL_INFO;
+            var log = MySqlNative.SQL_IMPORTAPIWARNINGLEVEL.SQL_IMPORT_WARNINGLEVEL_INFO;
             Set(key, ("AutoTrain", false), ("AllowAPIToAlterSchema", false), ("DataTruncationWarningLevel", log),
                 ("UnknownSegmentWarningLevel", log), ("UnknownFieldWarningLevel", log), ("UnknownComponentWarningLevel", log));
             string odd = Adt.Replace("MSG00001", "MSG00009").Replace("DOE^JOHN", new string('D', 40) + "^JOHN^Q") + "ZZZ|1\r";
@@ -345,7 +345,7 @@ namespace CSTests
             Assert.Contains("PID_F5_C3", all);
 
             var fatal = key.NewHL7Message(odd.Replace("MSG00009", "MSG00010"));
-            fatal.UnknownSegmentWarningLevel = My1.SQL_IMPORTAPIWARNINGLEVEL.enSQLFatal;
+            fatal.UnknownSegmentWarningLevel = MySqlNative.SQL_IMPORTAPIWARNINGLEVEL.enSQLFatal;
             Assert.False(fatal.ImportMessage());
             Assert.Contains("Missing Segment Tables", fatal.LastError);
         }
