@@ -5,8 +5,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 
-using HTHashTable = System.Collections.Hashtable;
-
 namespace UltraPortSQLObjects
 {
     /// <summary>
