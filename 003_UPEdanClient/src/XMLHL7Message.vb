@@ -224,11 +224,11 @@ Class XMLHL7Message
             Dim nFieldIDX As Integer
             Dim nComponentIDX As Integer
             Dim blnEmit As Boolean
-            Dim blnIgnce As Boolean
-            blnIgnce = True
+            Dim blnAddAsComponent As Boolean
+            blnAddAsComponent = True
             blnEmit = True
             For SX As Integer = 0 To oND.ChildNodes.Count - 1
-                blnIgnce = True
+                blnAddAsComponent = True
                 Dim oFieldND As XmlNode = oND.ChildNodes.Item(SX)
                 ' MSH.1 and MSH.2 carry the delimiters and are never added as components. A value
                 ' that is not 1 or 4 characters long after trimming is ignored, and the default
@@ -238,7 +238,7 @@ Class XMLHL7Message
                     If strDelim.Trim.Length = 1 Then
                         FieldDelimiter = strDelim.Trim
                     End If
-                    blnIgnce = False
+                    blnAddAsComponent = False
                 End If
 
                 If oFieldND.Name = "MSH.2" Then
@@ -246,7 +246,7 @@ Class XMLHL7Message
                     If strDelim.Trim.Length = 4 Then
                         EncodingCharacters = strDelim.Trim
                     End If
-                    blnIgnce = False
+                    blnAddAsComponent = False
                 End If
 
                 ' A field element without child elements becomes component 1 of that field. Its
@@ -254,7 +254,7 @@ Class XMLHL7Message
                 ' and the whole load fails.
                 If MyXML.GetChildNodes(oFieldND).Count = 0 Then
                     ' No Components
-                    If blnIgnce = True Then
+                    If blnAddAsComponent = True Then
                         nFieldIDX = Split(oFieldND.Name, ".")(1)
                         nComponentIDX = 1
                         Dim oHLCMP As XMLHL7Component = New XMLHL7Component(oHL7Segment, nFieldIDX, nComponentIDX)

@@ -36,11 +36,11 @@ namespace Anesthesia {
                 // throws and the method returns false.
                 socket.ReceiveTimeout = 3000;
                 bytes = socket.Receive(bytesReceived, bytesReceived.Length, 0);
-                String tme = Encoding.ASCII.GetString(bytesReceived, 0, bytes);
+                String reply = Encoding.ASCII.GetString(bytesReceived, 0, bytes);
                 socket.Close();
                 // MSA|AA is the application-accept acknowledgement; an AE or AR reply returns
                 // false.
-                if (tme.Contains("MSA|AA")) {
+                if (reply.Contains("MSA|AA")) {
                     return true;
                 }
                 else {
