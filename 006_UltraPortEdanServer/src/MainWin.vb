@@ -640,7 +640,7 @@ Public Class MainWin
                     Me.TopMost = True
                 Case 2
                     'TR
-                    Dim locn As New System.Drawing.Point(CInt(bounds.Width - Me.Width), bounds.Y)
+                    Dim locn As New System.Drawing.Point(bounds.Width - Me.Width, bounds.Y)
                     Me.Location = locn
                     Me.TopMost = True
                 Case 3
@@ -650,17 +650,17 @@ Public Class MainWin
                     Me.TopMost = True
                 Case 4
                     'within the working area, move the form to the lower left hand side and then set it to be always on top
-                    Dim locn As New System.Drawing.Point(0, CInt(bounds.Height - Me.Height))
+                    Dim locn As New System.Drawing.Point(0, bounds.Height - Me.Height)
                     Me.Location = locn
                     Me.TopMost = True
                 Case 5
                     'within the working area, move the form such that it will be in the lower right hand corner
-                    Dim locn As New System.Drawing.Point(CInt(bounds.Width - Me.Width), CInt(bounds.Height - Me.Height))
+                    Dim locn As New System.Drawing.Point(bounds.Width - Me.Width, bounds.Height - Me.Height)
                     Me.Location = locn
                     Me.TopMost = True
                 Case 6
                     'within the working area, move the form such that it will be in the lower center corner
-                    Dim locn As New System.Drawing.Point(CInt((bounds.Width / 2) - (Me.Width / 2)), CInt(bounds.Height - Me.Height))
+                    Dim locn As New System.Drawing.Point(CInt((bounds.Width / 2) - (Me.Width / 2)), bounds.Height - Me.Height)
                     Me.Location = locn
                     Me.TopMost = True
             End Select

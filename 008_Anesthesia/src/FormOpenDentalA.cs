@@ -756,7 +756,7 @@ namespace Anesthesia {
         Meth.GetVoid(MethodBase.GetCurrentMethod(),sender,procCur,formP,ControlChart);
         return;
       }
-      if (((FormProcEdit)formP).DialogResult == DialogResult.Cancel && !keepProcLocked) {        
+      if (formP.DialogResult == DialogResult.Cancel && !keepProcLocked) {        
         long procNum=procCur.ProcNum;
         string command = "UPDATE anesthproclock SET PatNum = 0, IsLockedProc = 0 WHERE LoggedInUser ='" + SOut.Long(Security.CurUser.UserNum) + "' AND ProcNum = '" + SOut.Long(procNum) + "'";
  				DataCore.NonQ(command);

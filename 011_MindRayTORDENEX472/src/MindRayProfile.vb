@@ -136,7 +136,7 @@ Public Class MindRayProfile
     Private Sub SetListOfMeasurements(ByVal dt As DataTable)
         ListOfMeasurements.Clear()
         With dt.DefaultView
-            For nIndex As Integer = 0 To CInt(.Count) - 1
+            For nIndex As Integer = 0 To .Count - 1
                 With .Item(nIndex)
                     Dim sMeasurement As String = CStr(.Item("MEASUREMENT"))
                     Dim blnRequired As Boolean = CBool(.Item("ISENABLED"))
@@ -359,7 +359,7 @@ Public Class MindRayProfile
                     ' The extended checks open and close a connection on ListenerPort, then ping
                     ' the monitor with a 1000 ms timeout.
                     Dim oConnector As SimpleSender = _
-                        CType(MyTORDENEXController.MyController.NewSimpleSender(Me.ListenerPort), SimpleSender)
+                        MyTORDENEXController.MyController.NewSimpleSender(Me.ListenerPort)
                     ' Disconnect is called whether or not Connect succeeded.
                     If Not oConnector.Connect(True) Then
                         sbErrors.AppendLine(oConnector.LastException.ExceptionMessage)
