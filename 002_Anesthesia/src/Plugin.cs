@@ -97,8 +97,7 @@ namespace Anesthesia {
 
         case "ContrChart.ModuleSelected_end":
           ContrChartA = new ContrChartA();
-          object x = new object();
-          x = sender;
+          object x = sender;
           // The sender is kept in a static field so other plugin code can reach the chart control.
           ControlChart = (ControlChart)x;
           try {

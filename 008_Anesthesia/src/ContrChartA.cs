@@ -71,8 +71,6 @@ namespace Anesthesia {
             // Reads the current patient from FormOpenDental on each tick, so the refresh follows
             // whichever patient is now selected.
             patNum = OpenDental.FormOpenDental.PatNumCur;
-            // This instance is never used.
-            ContrChartA ccA = new ContrChartA();
 
             // Refreshes only after ModuleSelected_end has started the timer, and only while the
             // preference allows it. Any exception from the refresh is swallowed, so a failed tick

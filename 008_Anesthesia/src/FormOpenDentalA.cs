@@ -590,18 +590,15 @@ namespace Anesthesia {
 
 
     public static void SaveFirstUser() { 
-      long pat = FormOpenDental.PatNumCur;
       long curUser = Security.CurUser.UserNum;  //The current user      
       long firstUser = Security.CurUser.UserNum; //UserNum of the original user
       long procNum = 0;
       if (curUser == firstUser) {
-        string umn = System.Environment.MachineName.ToString();
         AnesthPrefs.SaveFirstUser(procNum, curUser, firstUser);
       }
     }
 
     public static long GetFirstUser(long procNum) {
-      string command=string.Empty;
       long curFirstUserNum=0;
       try {
         curFirstUserNum = AnesthPrefs.GetFirstUser(procNum);        

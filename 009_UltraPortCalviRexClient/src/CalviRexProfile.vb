@@ -166,7 +166,6 @@ Class CalviRexProfile
                                 ' entry under an empty key.
                                 strValue = xh.GetAttribute(colNodesItems(y), "VALUE", "")
                                 Dim blnRequired As Boolean = xh.GetAttribute(colNodesItems(y), "REQUIRED", "True")
-                                Dim NuMM As New MindRayMeasurement("", False)
 
                                 With Me.ListOfMeasurements
                                     If .IndexOfKey(strValue.ToUpper) < 0 Then
