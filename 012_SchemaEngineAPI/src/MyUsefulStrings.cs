@@ -7,7 +7,7 @@ namespace SchemaEngineAPI
     /// </summary>
     internal static class MyUsefulStrings
     {
-        private static string foo;
+        private static string initializedMarker;
 
         public static string DTFormatUniversal = "yyyy-MM-dd HH:mm:ss.fff";
 
@@ -70,14 +70,14 @@ namespace SchemaEngineAPI
         {
             get
             {
-                if (string.IsNullOrEmpty(foo))
+                if (string.IsNullOrEmpty(initializedMarker))
                     return false;
                 return true;
             }
         }
-        internal static void SetFoo()
+        internal static void MarkInitialized()
         {
-            foo = "A";
+            initializedMarker = "A";
         }
     }
 }

@@ -155,7 +155,7 @@ namespace SchemaEngineAPI
                 nl.Append(Convert.ToChar(10));
                 MyUsefulStrings.vbLf = nl.ToString();
                 MyUsefulStrings.vbCrLf = MyUsefulStrings.vbCr + MyUsefulStrings.vbLf;
-                MyUsefulStrings.SetFoo();
+                MyUsefulStrings.MarkInitialized();
                 return true;
             }
             catch
