@@ -350,6 +350,8 @@ Public Class FrameworkTests
         Assert.NotEqual("", oSender.LastError)
         Dim oRouter As HL7Router = Ctl.NewHL7Router
         Assert.False(oRouter.TestConnection(nPort))
+        Assert.False(oRouter.TestConnection("127.0.0.1", nPort))
+        Assert.NotEqual("", oRouter.LastError)
         Dim m As HL7Message = Ctl.NewHL7Message
         m.LoadHL7MessageString(SampleMessage)
         m.SendToPortNumber = nPort
@@ -424,13 +426,6 @@ Public Class FrameworkTests
         Finally
             oServer.Stop()
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub ConnectionTestToAClosedAddressSaysWhy()
-        Dim oRouter As HL7Router = Ctl.NewHL7Router
-        Assert.False(oRouter.TestConnection("127.0.0.1", FreePort()))
-        Assert.NotEqual("", oRouter.LastError)
     End Sub
 
     <Fact>
