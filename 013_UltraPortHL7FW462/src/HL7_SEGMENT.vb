@@ -294,6 +294,7 @@ Public Class HL7Segment
     ''' </remarks>
     Public Property Value() As String
         Set(ByVal value As String)
+            Me.ClearErrors()
             Dim strText As String = CleanSegmentValue(value)
             'allow for name less segments (FileCnt Segment)
             Dim strName As String = strText
@@ -305,9 +306,8 @@ Public Class HL7Segment
 
             SegmentName = strName.ToUpper
 
-            ' The latch is not cleared first, so an error still recorded on this segment from an
-            ' earlier call also makes this assignment throw. A failure inside CleanSegmentValue
-            ' lands here too.
+            ' The latch is cleared first, so only an error from this assignment throws. A failure
+            ' inside CleanSegmentValue lands here too.
             If LastException.IsException = True Then
                 Throw New System.Exception(LastException.ExceptionMessage)
             End If

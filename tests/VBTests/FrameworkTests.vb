@@ -66,6 +66,8 @@ Public Class FrameworkTests
         Assert.Equal("PID", pid.SegmentName)
         pid.Field(5).RemoveInstance(1)
         Assert.Equal("DOE^JOHN", pid.Field(5).Value)
+        pid.Value = "PID|1||67890"
+        Assert.Equal("67890", pid.Field(3).Value)
     End Sub
 
     <Fact>
