@@ -265,11 +265,12 @@ namespace UltraPortMySQLOdbcObjects {
             _hl7DateString = DateValue.ToString("yyyyMMdd");
             string sTZ = HL7TimeZoneOffset;
 
-            // Minute precision always writes seconds as "00". Each full form is 14 or 17 digits
-            // plus the 5-character offset, for example 19 characters at seconds precision.
+            // Minute precision always writes seconds as "00". Each full form is 14 digits, or 14
+            // digits, a point and 3, plus the 5-character offset, for example 19 characters at
+            // seconds precision.
             _hl7DateTimeStringMinute = DateValue.ToString("yyyyMMddHHmm") + "00" + sTZ;
             _hl7DateTimeString = DateValue.ToString("yyyyMMddHHmmss") + sTZ;
-            _hl7LongDateTimeString = DateValue.ToString("yyyyMMddHHmmssfff") + sTZ;
+            _hl7LongDateTimeString = DateValue.ToString("yyyyMMddHHmmss.fff") + sTZ;
 
             Converted = true;
             return Converted;

@@ -239,6 +239,7 @@ namespace CSTests
             var date = MySqlKey("T16").HL7Date("20240105083000");
             Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), date.DateValue);
             Assert.StartsWith("20240105083000", date.HL7Value());
+            Assert.StartsWith("20240105083000.000", date.HL7Value(MySqlNative.HL7DateTimePrecision.enMilliseconds));
             Assert.False(new MySqlOdbc.HL7DateConverter().ConvertHL7DateString("2024-13-45"));
             Assert.Equal(new DateTime(2024, 1, 5, 8, 30, 0), new MySqlOdbc.HL7DateConverter("20240105083000+0100").DateValue);
             var pid = MySqlKey("T16").NewHL7Message(Adt.Replace("12345^^^MRN", "12345&A&B^^^MRN")).GetSegment(2);
