@@ -86,19 +86,14 @@ Module modAlraRixCommon
     Public Function MakeQueueFileName(ByVal strFolder As String, ByVal strProfID As String, ByVal strExtension As String) As String
         Static nFileCt As Long
         Static nYieldCt As Long
-        Static blnBusy As Boolean
+        Static oBusyLock As New Object
 
         Dim strPath As String
         Dim strName As String
 
-        ' This waits while another call holds the flag; both exit paths clear it, so a failed call
+        ' This waits while another call holds the lock; both exit paths release it, so a failed call
         ' does not block later ones.
-        If blnBusy = True Then
-            Do
-                Call System.Threading.Thread.Sleep(1)
-            Loop While blnBusy = True
-        End If
-        blnBusy = True
+        System.Threading.Monitor.Enter(oBusyLock)
         strName = Now().ToString("yyyyMMddHHmmss")
         Try
 
@@ -134,10 +129,10 @@ Module modAlraRixCommon
                 nYieldCt = 0
                 GC.Collect()
             End If
-            blnBusy = False
+            System.Threading.Monitor.Exit(oBusyLock)
             MakeQueueFileName = strPath
         Catch ex As Exception
-            blnBusy = False
+            System.Threading.Monitor.Exit(oBusyLock)
             MakeQueueFileName = ""
         End Try
     End Function
