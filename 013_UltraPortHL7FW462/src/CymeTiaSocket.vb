@@ -155,8 +155,8 @@ Friend Class CymeTiaSocket
                                 Send(strReply)
                                 RaiseEvent HL7ReplySent(m_SocketID, strReply)
                             Else
-                                RaiseEvent HL7MessageArrival(m_SocketID, strHL7Packet, strReply)  ' this is the Main message Arrival..
                                 Try
+                                    RaiseEvent HL7MessageArrival(m_SocketID, strHL7Packet, strReply)  ' this is the Main message Arrival..
                                     If strReply.Length > 0 Then
 
                                         Send(strReply)
@@ -168,8 +168,8 @@ Friend Class CymeTiaSocket
 
                             End If
                         Else
-                            RaiseEvent HL7MessageArrival(m_SocketID, strHL7Packet, strReply)  ' this is the Main message Arrival..
                             Try
+                                RaiseEvent HL7MessageArrival(m_SocketID, strHL7Packet, strReply)  ' this is the Main message Arrival..
                                 If strReply.Length > 0 Then
 
                                     Send(strReply)
